@@ -2,26 +2,26 @@ Imports System.Reflection
 Imports System.Security.Cryptography.X509Certificates
 Imports System.ServiceModel
 Imports SPIDBLib
-Imports MELRADEXLicenseLib
-Imports MELRADEXStdBaseLib
-Imports MELRADEXStdBaseWLib
-Imports MELRADEXStdEnumLib
-Imports MELRADEXStdEnumLib.MFTEnums
+Imports SPILicenseLib
+Imports SPIStdBaseLib
+Imports SPIStdBaseWLib
+Imports SPIStdEnumLib
+Imports SPIStdEnumLib.MFTEnums
 Imports System.Text
 
 
 ''' <summary>
 ''' Holds one computer's service settings, read from the shared DBAgentConfig dataset in
-''' clsMELRADEXComConfig. Constructing it can add ServiceConfigs, AgentConfigs and AgentConnections
+''' clsSPIComConfig. Constructing it can add ServiceConfigs, AgentConfigs and AgentConnections
 ''' rows to that dataset.
 ''' </summary>
 Public Class ComputerConfig
 
     Private ModuleName As String = "ComputerConfig"
-    Private _clsMELRADEXComConfig As MELRADEXComConfig
-    Friend ReadOnly Property clsMELRADEXComConfig() As MELRADEXComConfig
+    Private _clsSPIComConfig As SPIComConfig
+    Friend ReadOnly Property clsSPIComConfig() As SPIComConfig
         Get
-            Return _clsMELRADEXComConfig
+            Return _clsSPIComConfig
         End Get
     End Property
 
@@ -181,8 +181,8 @@ Public Class ComputerConfig
 
     Public ReadOnly Property MaxFileCopiesDescription() As String
         Get
-            Return MELRADEX_Msg(6643) _
-                & MELRADEX_Msg(6644)
+            Return SPI_Msg(6643) _
+                & SPI_Msg(6644)
         End Get
     End Property
     Private _MaxDiskBusy As Short
@@ -194,19 +194,19 @@ Public Class ComputerConfig
             ' Assigning the current value again neither stores nor logs anything.
             If value <> _MaxDiskBusy Then
                 _MaxDiskBusy = value
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                    cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("{0} MaxdiskBusy={1:n0}", Me.ComputerName, _MaxDiskBusy), True, True)
+                If cSPI.cSPILog.LogIsActive Then
+                    cSPI.cSPILog.InsertMsg(String.Format("{0} MaxdiskBusy={1:n0}", Me.ComputerName, _MaxDiskBusy), True, True)
                 End If
             End If
         End Set
     End Property
     Public ReadOnly Property MaxDiskBusyDescription() As String
         Get
-            ' The default shown comes from clsMELRADEXComConfig, not from this computer's value.
-            Return MELRADEX_Msg(6645) _
-                & MELRADEX_Msg(6646) _
-                & MELRADEX_Msg(6647) _
-                & String.Format(MELRADEX_Msg(6943), clsMELRADEXComConfig.DefaultMaxDiskBusy)
+            ' The default shown comes from clsSPIComConfig, not from this computer's value.
+            Return SPI_Msg(6645) _
+                & SPI_Msg(6646) _
+                & SPI_Msg(6647) _
+                & String.Format(SPI_Msg(6943), clsSPIComConfig.DefaultMaxDiskBusy)
         End Get
     End Property
 
@@ -300,27 +300,27 @@ Public Class ComputerConfig
     ''' adds one. It then copies the settings and builds either listen ports or destination configs.
     ''' Last, it picks the current connection.
     ''' </summary>
-    Friend Sub New(ByVal clsMELRADEXComConfig As MELRADEXComConfig,
+    Friend Sub New(ByVal clsSPIComConfig As SPIComConfig,
                    ByVal ComputerName As String)
         Dim FirstCallId As Int32
         Try
-            ' ModuleName is set before MELRADEXEnter so that trace lines carry the computer name.
+            ' ModuleName is set before SPIEnter so that trace lines carry the computer name.
             ModuleName = String.Format("ComputerConfig[{0}]", ComputerName)
-            FirstCallId = cMELRADEX.MELRADEXEnter(ModuleName & ".New", MELRADEXBase.EnterExitTraceLevels.Low)
+            FirstCallId = cSPI.SPIEnter(ModuleName & ".New", SPIBase.EnterExitTraceLevels.Low)
 
-            _clsMELRADEXComConfig = clsMELRADEXComConfig
+            _clsSPIComConfig = clsSPIComConfig
             _ComputerName = ComputerName
             ' ComputerNameUpper must be set before the row lookup, the local-machine tests and
             ' BuildDestinationConfigs, which all compare against it.
             _ComputerNameUpper = _ComputerName.ToUpperInvariant
             ' If several rows share the name in different case, the first in table order wins.
             Dim NewServiceConfigRow As DBAgentConfig.ServiceConfigsRow = _
-                (From s As DBAgentConfig.ServiceConfigsRow In clsMELRADEXComConfig.s_DBConfig.ServiceConfigs _
+                (From s As DBAgentConfig.ServiceConfigsRow In clsSPIComConfig.s_DBConfig.ServiceConfigs _
                  Where s.ComputerName.ToUpperInvariant = Me.ComputerNameUpper _
                  Select s).FirstOrDefault
             If NewServiceConfigRow Is Nothing Then
                 ' Add a new service configs row for this new computer.
-                NewServiceConfigRow = clsMELRADEXComConfig.s_DBConfig.ServiceConfigs.NewServiceConfigsRow
+                NewServiceConfigRow = clsSPIComConfig.s_DBConfig.ServiceConfigs.NewServiceConfigsRow
                 With NewServiceConfigRow
                     .AgentOptions = 0
                     .AlterDate = DateTime.UtcNow
@@ -328,7 +328,7 @@ Public Class ComputerConfig
                     .CertFindType = X509FindType.FindByTimeNotYetValid
                     .CertMatchValue = ""
                     .ComputerName = ComputerName
-                    .DBGUID = clsMELRADEXComConfig.s_DBGuid
+                    .DBGUID = clsSPIComConfig.s_DBGuid
                     .DestLimitBytesPerMS = 0
                     .Flags = 0
                     .MaxDiskBusy = 0
@@ -349,10 +349,10 @@ Public Class ComputerConfig
                 ' The row is added but changes are not accepted, so its RowState stays Added. The
                 ' check below relies on this to leave ConfiguredMachine False for a row created in
                 ' this call.
-                clsMELRADEXComConfig.s_DBConfig.ServiceConfigs.AddServiceConfigsRow(NewServiceConfigRow)
+                clsSPIComConfig.s_DBConfig.ServiceConfigs.AddServiceConfigsRow(NewServiceConfigRow)
 
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                    cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Adding new ServiceConfigsRow for {0}", NewServiceConfigRow.ComputerName), True, True)
+                If cSPI.cSPILog.LogIsActive Then
+                    cSPI.cSPILog.InsertMsg(String.Format("Adding new ServiceConfigsRow for {0}", NewServiceConfigRow.ComputerName), True, True)
                 End If
             End If
             ' ConfiguredMachine is set only for a row that existed before this call and belongs to
@@ -386,7 +386,7 @@ Public Class ComputerConfig
             TracePath = NewServiceConfigRow.TracePath
 
             ' SourceDBName is Nothing when no SourceDatabases row has this DBGUID.
-            _SourceDBName = (From d In clsMELRADEXComConfig.s_DBConfig.SourceDatabases _
+            _SourceDBName = (From d In clsSPIComConfig.s_DBConfig.SourceDatabases _
                              Where d.DBGUID = NewServiceConfigRow.DBGUID _
                              Select d.Description).FirstOrDefault
             _DBGUID = NewServiceConfigRow.DBGUID
@@ -394,8 +394,8 @@ Public Class ComputerConfig
             Dim LocalListenPortsLoaded As Boolean = False
             ' Only FSC or FSN running on this computer loads listen ports. For other programs or
             ' other computers, ListenPorts stays Nothing.
-            If cMELRADEX.MELRADEXProgramId = MELRADEXBase.MELRADEXProgramIds.FSC _
-                    OrElse cMELRADEX.MELRADEXProgramId = MELRADEXBase.MELRADEXProgramIds.FSN Then
+            If cSPI.SPIProgramId = SPIBase.SPIProgramIds.FSC _
+                    OrElse cSPI.SPIProgramId = SPIBase.SPIProgramIds.FSN Then
                 If ComputerNameUpper = MachineName.LocalMachine.ComputerNameUpper Then
                     ' Now load outbound connection details for the current machine.
                     InitializeListenPorts(NewServiceConfigRow)
@@ -409,12 +409,12 @@ Public Class ComputerConfig
                 ' A ClientCreatesConnection computer seen by the FSC program of the FSC product
                 ' gets no destinations. CurrentConnectionConfig then stays Nothing, and the
                 ' CurConn properties return their fallbacks.
-                If cMELRADEX.ProductCategory = MELRADEXBase.ProductCategories.FSC _
-                        AndAlso cMELRADEX.MELRADEXProgramId = MELRADEXBase.MELRADEXProgramIds.FSC _
+                If cSPI.ProductCategory = SPIBase.ProductCategories.FSC _
+                        AndAlso cSPI.SPIProgramId = SPIBase.SPIProgramIds.FSC _
                         AndAlso (NewServiceConfigRow.Flags And Server_ServiceConfigsFlags.ClientCreatesConnection) <> 0 _
                         AndAlso ListenPorts Is Nothing Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg("No outbound connection will be created for a machine configured with ClientCreatesConnection. ", True, True)
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg("No outbound connection will be created for a machine configured with ClientCreatesConnection. ", True, True)
                     End If
                 Else
 
@@ -428,16 +428,16 @@ Public Class ComputerConfig
             ' filled above.
             LoadCurrentConnectionConfig()
 
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                cMELRADEX.cMELRADEXLog.InsertMsg("New: " & Me.ToString, True, True)
+            If cSPI.cSPILog.LogIsActive Then
+                cSPI.cSPILog.InsertMsg("New: " & Me.ToString, True, True)
             End If
         Catch ex As Exception
             ' The error is attached and then rethrown, and the Finally block always closes the
             ' trace entry.
-            cMELRADEX.MELRADEX_ErrAttach(0, "", False, -1, False, 0, 0, ex, "")
+            cSPI.SPI_ErrAttach(0, "", False, -1, False, 0, 0, ex, "")
             Throw
         Finally
-            cMELRADEX.MELRADEXExit(FirstCallId)
+            cSPI.SPIExit(FirstCallId)
         End Try
 
     End Sub
@@ -459,7 +459,7 @@ Public Class ComputerConfig
         StrBuff.AppendFormat("ComputerConfig ComputerName={0}", ComputerName)
         StrBuff.AppendFormat(", ServiceConfigFlags={0}", ServiceConfigsFlags)
         StrBuff.Append(Environment.NewLine)
-        StrBuff.AppendFormat("    ConfigPath={0}", clsMELRADEXComConfig.ConfigPath)
+        StrBuff.AppendFormat("    ConfigPath={0}", clsSPIComConfig.ConfigPath)
 
         StrBuff.Append(Environment.NewLine)
         StrBuff.AppendFormat("    MaxDiskBusy={0:n0}%", MaxDiskBusy)
@@ -519,7 +519,7 @@ Public Class ComputerConfig
     Private Sub InitializeListenPorts(ByVal ServiceConfigsRow As DBAgentConfig.ServiceConfigsRow)
         Dim FirstCallId As Int32
         Try
-            FirstCallId = cMELRADEX.MELRADEXEnter(ModuleName & ".InitializeListenPorts", MELRADEXBase.EnterExitTraceLevels.Low)
+            FirstCallId = cSPI.SPIEnter(ModuleName & ".InitializeListenPorts", SPIBase.EnterExitTraceLevels.Low)
 
             _ListenPorts = New System.Collections.ObjectModel.ObservableCollection(Of OutboundConnection)
             ' Going through the setter logs the change to Nothing when a connection was set.
@@ -537,21 +537,21 @@ Public Class ComputerConfig
                 Exit Sub
             End If
 
-            Dim SourceDBRow As DBAgentConfig.SourceDatabasesRow = clsMELRADEXComConfig.s_DBConfig.SourceDatabases.FindByDBGUID(ServiceConfigsRow.DBGUID)
+            Dim SourceDBRow As DBAgentConfig.SourceDatabasesRow = clsSPIComConfig.s_DBConfig.SourceDatabases.FindByDBGUID(ServiceConfigsRow.DBGUID)
             ' Ordering by binding type, port and encryption type puts equal rows next to each
             ' other. The loop below can then collapse them by comparing each row only with the
             ' previous one.
-            Dim AuthAgentConfigs As List(Of DBAgentConfig.AgentConfigsRow) = (From a In clsMELRADEXComConfig.s_DBConfig.AgentConfigs _
+            Dim AuthAgentConfigs As List(Of DBAgentConfig.AgentConfigsRow) = (From a In clsSPIComConfig.s_DBConfig.AgentConfigs _
                                                                               Where a.ServiceConfigId = ServiceConfigsRow.ServiceConfigId _
                                                                                  AndAlso a.BindingType <> BindingTypes.NamedPipes _
                                                                               Order By a.BindingType, a.PortNumber, a.EncryptionType _
                                                                               Select a).ToList
             ' Defaults are created only when there are no non-pipe rows and local defaults are
             ' allowed.
-            If AuthAgentConfigs.Count = 0 AndAlso clsMELRADEXComConfig.AllowDefaultLocalConnections AndAlso Not ClientCreatesConnection Then
+            If AuthAgentConfigs.Count = 0 AndAlso clsSPIComConfig.AllowDefaultLocalConnections AndAlso Not ClientCreatesConnection Then
 
                 CreateDefaultAgentConfigs(ComputerName, AgentConfig_Flags.AllowExportLocally, BindingTypes.Tcp, EncryptionTypes.Default, 0)
-                AuthAgentConfigs = (From a In clsMELRADEXComConfig.s_DBConfig.AgentConfigs _
+                AuthAgentConfigs = (From a In clsSPIComConfig.s_DBConfig.AgentConfigs _
                                                                               Where a.ServiceConfigId = ServiceConfigsRow.ServiceConfigId _
                                                                                  AndAlso a.BindingType <> BindingTypes.NamedPipes _
                                                                               Select a).ToList
@@ -571,7 +571,7 @@ Public Class ComputerConfig
                         ' row with PortNumber equal to DefaultTCPPort therefore give one listen
                         ' port.
                         If PortNumber = 0 Then
-                            PortNumber = clsMELRADEXComConfig.DefaultTCPPort
+                            PortNumber = clsSPIComConfig.DefaultTCPPort
                         End If
                         Dim EncryptionType As Integer = 0
                         EncryptionType = .EncryptionType
@@ -591,11 +591,11 @@ Public Class ComputerConfig
 
             Next
         Catch ex As Exception
-            cMELRADEX.MELRADEX_ErrAttach(0, "", False, -1, False, 0, 0, ex, "")
+            cSPI.SPI_ErrAttach(0, "", False, -1, False, 0, 0, ex, "")
             Throw
 
         Finally
-            cMELRADEX.MELRADEXExit(FirstCallId)
+            cSPI.SPIExit(FirstCallId)
         End Try
     End Sub
 
@@ -605,15 +605,15 @@ Public Class ComputerConfig
         Dim FirstCallId As Int32
         Dim AssertedCaught As Boolean = False
         Try
-            FirstCallId = cMELRADEX.MELRADEXEnter(ModuleName & ".BuildDestinationConfigs" &
+            FirstCallId = cSPI.SPIEnter(ModuleName & ".BuildDestinationConfigs" &
                                         " CreateDefault=" & CreateDefault,
-                                        MELRADEXBase.EnterExitTraceLevels.Low)
+                                        SPIBase.EnterExitTraceLevels.Low)
 
             ' The local machine gets no default destinations when local defaults are disallowed or
             ' the computer is a client.
             If ComputerNameUpper = MachineName.LocalMachine.ComputerNameUpper Then
                 ' Do not create default connectionconfigs for local machine
-                If Not clsMELRADEXComConfig.AllowDefaultLocalConnections OrElse ClientCreatesConnection Then
+                If Not clsSPIComConfig.AllowDefaultLocalConnections OrElse ClientCreatesConnection Then
                     CreateDefault = False
                 End If
             End If
@@ -623,7 +623,7 @@ Public Class ComputerConfig
             ' Programs other than FSC and FSN reach the local service over Named Pipes. The entry
             ' is added once, because the check finds any pipe destination already present.
             If ComputerNameUpper = MachineName.LocalMachine.ComputerNameUpper AndAlso
-                cMELRADEX.MELRADEXProgramId <> MELRADEXBase.MELRADEXProgramIds.FSC AndAlso cMELRADEX.MELRADEXProgramId <> MELRADEXBase.MELRADEXProgramIds.FSN Then
+                cSPI.SPIProgramId <> SPIBase.SPIProgramIds.FSC AndAlso cSPI.SPIProgramId <> SPIBase.SPIProgramIds.FSN Then
                 ' Add Named Pipes for this client.
                 If Not (From d In DestinationConfigs
                         Where d.BindingType = BindingTypes.NamedPipes).Select(Function(d) True).FirstOrDefault Then
@@ -636,7 +636,7 @@ Public Class ComputerConfig
             BuildDestinationConfigsFromAgentConnections()
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             AssertedCaught = True
             Throw
         Finally
@@ -655,7 +655,7 @@ Public Class ComputerConfig
                 CreateDefaultAgentConfigs(ComputerName, AgentConfig_Flags.AllowExportLocally)
             End If
 Done:
-            cMELRADEX.MELRADEXExit(FirstCallId)
+            cSPI.SPIExit(FirstCallId)
         End Try
     End Sub
 
@@ -668,34 +668,34 @@ Done:
         Dim FirstCallId As Int32
         Try
 
-            FirstCallId = cMELRADEX.MELRADEXEnter(ModuleName & ".BuildDestinationConfigsFromAgentConnections",
-                                        MELRADEXBase.EnterExitTraceLevels.Low)
+            FirstCallId = cSPI.SPIEnter(ModuleName & ".BuildDestinationConfigsFromAgentConnections",
+                                        SPIBase.EnterExitTraceLevels.Low)
 
             ' DestExchangeConfig is chosen again during this pass.
             _DestExchangeConfig = Nothing
 
 
             ' LocalServiceConfigIds is a list of ServiceConfig's local to this machine.
-            Dim LocalServiceConfigIds As List(Of Guid) = (From s In clsMELRADEXComConfig.s_DBConfig.ServiceConfigs
-                                                          Where s.ComputerName.ToUpperInvariant = MELRADEXStdBaseWLib.MachineName.LocalMachine.ComputerNameUpper
+            Dim LocalServiceConfigIds As List(Of Guid) = (From s In clsSPIComConfig.s_DBConfig.ServiceConfigs
+                                                          Where s.ComputerName.ToUpperInvariant = SPIStdBaseWLib.MachineName.LocalMachine.ComputerNameUpper
                                                           Order By s.AlterDate Descending
                                                           Select s.ServiceConfigId).Distinct.ToList
 
-            Dim DestServiceConfigIds As List(Of Guid) = (From s In clsMELRADEXComConfig.s_DBConfig.ServiceConfigs
+            Dim DestServiceConfigIds As List(Of Guid) = (From s In clsSPIComConfig.s_DBConfig.ServiceConfigs
                                                          Where s.ComputerName.ToUpperInvariant = Me.ComputerNameUpper
                                                          Order By s.ComputerName, s.AlterDate Descending
                                                          Select s.ServiceConfigId).Distinct.ToList
 
             ' Build list of Agent Configs supporting the clients
-            Dim DestAgentConfigs = (From a In clsMELRADEXComConfig.s_DBConfig.AgentConfigs
-                                    Join c In clsMELRADEXComConfig.s_DBConfig.AgentConnections _
+            Dim DestAgentConfigs = (From a In clsSPIComConfig.s_DBConfig.AgentConfigs
+                                    Join c In clsSPIComConfig.s_DBConfig.AgentConnections _
                                         On a.AgentConfigId Equals c.RouteAgentConfigId _
                                     Where LocalServiceConfigIds.Contains(c.SourceServiceConfigId) _
                                         AndAlso DestServiceConfigIds.Contains(a.ServiceConfigId) _
                                     Order By c.Priority, a.BindingType, a.EncryptionType, c.AlterDate Descending _
                                     Select a, c).ToList
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("From AgentConnections: LocalServiceConfigIds.Count={0:n0}, DestServiceConfigIds.Count={1:n0}, DestAgentConfigs.Count={2:n0}",
+            If cSPI.cSPILog.LogIsActive Then
+                cSPI.cSPILog.InsertMsg(String.Format("From AgentConnections: LocalServiceConfigIds.Count={0:n0}, DestServiceConfigIds.Count={1:n0}, DestAgentConfigs.Count={2:n0}",
                                                      LocalServiceConfigIds.Count,
                                                      DestServiceConfigIds.Count,
                                                      DestAgentConfigs.Count),
@@ -707,7 +707,7 @@ Done:
                 Dim PortNumber As Integer = AgentConfig.a.PortNumber
                 Dim EncryptionType As Integer
                 If PortNumber = 0 Then
-                    PortNumber = clsMELRADEXComConfig.DefaultTCPPort
+                    PortNumber = clsSPIComConfig.DefaultTCPPort
                 End If
                 EncryptionType = AgentConfig.a.EncryptionType
                 If EncryptionType = 0 Then
@@ -728,12 +728,12 @@ Done:
                         DestExchangeConfig.PortResolved = PortNumber Then
                         ' Do nothing, the exchange config already covers this connection
                     Else
-                        If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                            cMELRADEX.cMELRADEXLog.InsertMsg("Adding OutboundConnection from AgentConnection reference.", True, True)
+                        If cSPI.cSPILog.LogIsActive Then
+                            cSPI.cSPILog.InsertMsg("Adding OutboundConnection from AgentConnection reference.", True, True)
                         End If
                         ' Add DestinationConfig with AgentConnection information
                         Dim cOutboundConnection As New OutboundConnection(Me, AgentConfig.a, AgentConfig.c)
-                        If Not clsMELRADEXComConfig.ForLocalConfigUtility Then
+                        If Not clsSPIComConfig.ForLocalConfigUtility Then
                             If cOutboundConnection.EnableUseForConfiguration AndAlso
                                 Me.DestExchangeConfig Is Nothing OrElse
                                 cOutboundConnection.BindingType = BindingTypes.NamedPipes Then
@@ -747,14 +747,14 @@ Done:
             Next
 
             ' Default connection rows are not created for the local config utility.
-            If Not clsMELRADEXComConfig.ForLocalConfigUtility Then
+            If Not clsSPIComConfig.ForLocalConfigUtility Then
                 ' If there is no AgentConnection to this computer, then at least
                 ' create connection defaults to this machine.
 
                 ' Find the possible connections
                 Dim ComputerAgentConfigs As List(Of DBAgentConfig.AgentConfigsRow) = _
-                    (From a In clsMELRADEXComConfig.s_DBConfig.AgentConfigs _
-                     From c In clsMELRADEXComConfig.s_DBConfig.AgentConnections.Where(Function(x) x.RouteAgentConfigId = a.AgentConfigId AndAlso
+                    (From a In clsSPIComConfig.s_DBConfig.AgentConfigs _
+                     From c In clsSPIComConfig.s_DBConfig.AgentConnections.Where(Function(x) x.RouteAgentConfigId = a.AgentConfigId AndAlso
                                                                                     LocalServiceConfigIds.Contains(x.SourceServiceConfigId)).DefaultIfEmpty _
                      Where c Is Nothing _
                         AndAlso DestServiceConfigIds.Contains(a.ServiceConfigId) _
@@ -770,7 +770,7 @@ Done:
                 If ComputerNameUpper = MachineName.LocalMachine.ComputerNameUpper Then
                     destSCfg = Me
                 Else
-                    destSCfg = clsMELRADEXComConfig.FindOrCreateComputerConfig(MachineName.LocalMachine.ComputerName)
+                    destSCfg = clsSPIComConfig.FindOrCreateComputerConfig(MachineName.LocalMachine.ComputerName)
                 End If
                 DestinationServiceConfigId = destSCfg.ServiceConfigId
 
@@ -782,7 +782,7 @@ Done:
                         Dim EncryptionType As Integer
                         Dim PortNumber As Integer = AgentConfig.PortNumber
                         If PortNumber = 0 Then
-                            PortNumber = clsMELRADEXComConfig.DefaultTCPPort
+                            PortNumber = clsSPIComConfig.DefaultTCPPort
                         End If
                         EncryptionType = AgentConfig.EncryptionType
                         If EncryptionType = 0 Then
@@ -802,10 +802,10 @@ Done:
                                 ' Do nothing, the exchange config already covers this connection
                             Else
                                 Dim newAgentConnectionRow As DBAgentConfig.AgentConnectionsRow
-                                newAgentConnectionRow = clsMELRADEXComConfig.s_DBConfig.AgentConnections.NewAgentConnectionsRow
+                                newAgentConnectionRow = clsSPIComConfig.s_DBConfig.AgentConnections.NewAgentConnectionsRow
                                 With newAgentConnectionRow
                                     .AccessName = AgentConfig.AccessName
-                                    .AlterDate = MELRADEXBase.DBDateZero
+                                    .AlterDate = SPIBase.DBDateZero
                                     .BestBytesPerMS = 0
                                     .Compression = 0
                                     .ConnectionId = Guid.NewGuid
@@ -814,7 +814,7 @@ Done:
                                     .Latency = 0
                                     .LimitBytesPerMS = 0
                                     .LimitPercentOfNet = 1.0
-                                    .PerformanceTestDate = MELRADEXBase.DBDateZero
+                                    .PerformanceTestDate = SPIBase.DBDateZero
                                     ' Priority sorts ascending in SortOutboundConnections. These
                                     ' auto-created connections at 100 therefore come after the
                                     ' Named Pipes connection, which uses 0.
@@ -828,18 +828,18 @@ Done:
                                     .SourceServiceConfigId = DestinationServiceConfigId
                                     .TimeoutSeconds = 0
                                 End With
-                                clsMELRADEXComConfig.s_DBConfig.AgentConnections.AddAgentConnectionsRow(newAgentConnectionRow)
+                                clsSPIComConfig.s_DBConfig.AgentConnections.AddAgentConnectionsRow(newAgentConnectionRow)
                                 ' AcceptChanges on the table marks every pending AgentConnections
                                 ' row Unchanged, not only the row just added.
-                                clsMELRADEXComConfig.s_DBConfig.AgentConnections.AcceptChanges()
-                                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                    cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Created default AgentConnectionsRow from {0} to AccessName={1}, EncryptionType={2}",
+                                clsSPIComConfig.s_DBConfig.AgentConnections.AcceptChanges()
+                                If cSPI.cSPILog.LogIsActive Then
+                                    cSPI.cSPILog.InsertMsg(String.Format("Created default AgentConnectionsRow from {0} to AccessName={1}, EncryptionType={2}",
                                                        MachineName.LocalMachine.ComputerName,
                                                        newAgentConnectionRow.AccessName,
                                                        CType(AgentConfig.EncryptionType, EncryptionTypes)), True, True)
                                 End If
                                 Dim cOutboundConnection As New OutboundConnection(Me, AgentConfig, newAgentConnectionRow)
-                                If Not clsMELRADEXComConfig.ForLocalConfigUtility Then
+                                If Not clsSPIComConfig.ForLocalConfigUtility Then
                                     If cOutboundConnection.EnableUseForConfiguration AndAlso
                                         Me.DestExchangeConfig Is Nothing OrElse
                                         cOutboundConnection.BindingType = BindingTypes.NamedPipes Then
@@ -854,7 +854,7 @@ Done:
                 Next
             End If
 
-            If Not clsMELRADEXComConfig.ForLocalConfigUtility Then
+            If Not clsSPIComConfig.ForLocalConfigUtility Then
                 ' Wrap up by creating a default destination
                 If DestExchangeConfig Is Nothing AndAlso
                     DestinationConfigs.Count > 0 Then
@@ -868,10 +868,10 @@ Done:
                 End If
             End If
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEXExit(FirstCallId)
+            cSPI.SPIExit(FirstCallId)
         End Try
     End Sub
 
@@ -887,22 +887,22 @@ Done:
         If ComputerNameUpper = MachineName.LocalMachine.ComputerNameUpper Then
             Try
 
-                FirstCallId = cMELRADEX.MELRADEXEnter(ModuleName & ".AddNamedPipesConnection",
-                                            MELRADEXBase.EnterExitTraceLevels.Low)
+                FirstCallId = cSPI.SPIEnter(ModuleName & ".AddNamedPipesConnection",
+                                            SPIBase.EnterExitTraceLevels.Low)
 
                 Dim LocalConnectionConnectionRow As DBAgentConfig.AgentConnectionsRow = Nothing
 
-                Dim LocalConnectionAgentRow As DBAgentConfig.AgentConfigsRow = (From c In clsMELRADEXComConfig.s_DBConfig.AgentConfigs
+                Dim LocalConnectionAgentRow As DBAgentConfig.AgentConfigsRow = (From c In clsSPIComConfig.s_DBConfig.AgentConfigs
                                                                                Where c.BindingType = BindingTypes.NamedPipes
                                                                                Select c).FirstOrDefault
 
                 If LocalConnectionAgentRow Is Nothing Then
                     ' Create default Named Pipes AgentConfigRow and AgentConnectionRow
-                    Dim newAgentRow As DBAgentConfig.AgentConfigsRow = clsMELRADEXComConfig.s_DBConfig.AgentConfigs.NewAgentConfigsRow
+                    Dim newAgentRow As DBAgentConfig.AgentConfigsRow = clsSPIComConfig.s_DBConfig.AgentConfigs.NewAgentConfigsRow
                     With newAgentRow
                         .AccessName = MachineName.LocalMachine.ComputerName
                         .AgentConfigId = Guid.NewGuid
-                        .AlterDate = MELRADEXBase.DBDateZero
+                        .AlterDate = SPIBase.DBDateZero
                         .AlterUser = "Default"
                         .BindingType = BindingTypes.NamedPipes
                         .EncryptionType = 100
@@ -914,15 +914,15 @@ Done:
                         .ServiceConfigId = Me.ServiceConfigId
                         .TimeoutSeconds = 0
                     End With
-                    clsMELRADEXComConfig.s_DBConfig.AgentConfigs.AddAgentConfigsRow(newAgentRow)
+                    clsSPIComConfig.s_DBConfig.AgentConfigs.AddAgentConfigsRow(newAgentRow)
                     newAgentRow.AcceptChanges()
 
                     ' Add AgentConnections row to go with default AgentConfigsRow
                     Dim newAgentConnectionRow As DBAgentConfig.AgentConnectionsRow
-                    newAgentConnectionRow = clsMELRADEXComConfig.s_DBConfig.AgentConnections.NewAgentConnectionsRow
+                    newAgentConnectionRow = clsSPIComConfig.s_DBConfig.AgentConnections.NewAgentConnectionsRow
                     With newAgentConnectionRow
                         .AccessName = newAgentRow.AccessName
-                        .AlterDate = MELRADEXBase.DBDateZero
+                        .AlterDate = SPIBase.DBDateZero
                         .BestBytesPerMS = 0
                         .Compression = 0
                         .ConnectionId = Guid.NewGuid
@@ -932,7 +932,7 @@ Done:
                         .Latency = 0
                         .LimitBytesPerMS = 0
                         .LimitPercentOfNet = 1.0
-                        .PerformanceTestDate = MELRADEXBase.DBDateZero
+                        .PerformanceTestDate = SPIBase.DBDateZero
                         ' Connection Priority
                         .Priority = 0
                         .RouteAgentConfigId = newAgentRow.AgentConfigId
@@ -942,7 +942,7 @@ Done:
                         .SourceServiceConfigId = Me.ServiceConfigId
                         .TimeoutSeconds = 0
                     End With
-                    clsMELRADEXComConfig.s_DBConfig.AgentConnections.AddAgentConnectionsRow(newAgentConnectionRow)
+                    clsSPIComConfig.s_DBConfig.AgentConnections.AddAgentConnectionsRow(newAgentConnectionRow)
                     newAgentConnectionRow.AcceptChanges()
 
                     LocalConnectionAgentRow = newAgentRow
@@ -950,10 +950,10 @@ Done:
                 End If
                 cOutboundConnection = New OutboundConnection(Me, LocalConnectionAgentRow, LocalConnectionConnectionRow)
             Catch ex As Exception
-                MELRADEX_AssertErrAttach(ex, "", "")
+                SPI_AssertErrAttach(ex, "", "")
                 Throw
             Finally
-                cMELRADEX.MELRADEXExit(FirstCallId)
+                cSPI.SPIExit(FirstCallId)
 
             End Try
         End If
@@ -994,8 +994,8 @@ Done:
         Dim FirstCallId As Int32
         Try
 
-            FirstCallId = cMELRADEX.MELRADEXEnter(ModuleName & ".CreateDefaultAgentConfigs",
-                                        MELRADEXBase.EnterExitTraceLevels.Low)
+            FirstCallId = cSPI.SPIEnter(ModuleName & ".CreateDefaultAgentConfigs",
+                                        SPIBase.EnterExitTraceLevels.Low)
 
             ' An empty or Nothing access name falls back to ComputerName.
             If Len(AccessName) = 0 Then
@@ -1009,8 +1009,8 @@ Done:
 
             ' With OutboundStatusOnly no active row is created, and so no active connection row is
             ' created below either.
-            If Not clsMELRADEXComConfig.OutboundStatusOnly Then
-                cnactiveFs = clsMELRADEXComConfig.s_DBConfig.AgentConfigs.NewAgentConfigsRow
+            If Not clsSPIComConfig.OutboundStatusOnly Then
+                cnactiveFs = clsSPIComConfig.s_DBConfig.AgentConfigs.NewAgentConfigsRow
                 With cnactiveFs
                     .AccessName = AccessName
                     .AgentConfigId = Guid.NewGuid
@@ -1020,7 +1020,7 @@ Done:
                     .EncryptionType = CInt(EncryptionType)
                     .Flags = ConfigFlags
                     If (ConfigFlags And AgentConfig_Flags.AllowExportLocally) > 0 Then
-                        .AlterDate = MELRADEXBase.DBDateZero ' Force mechanism to listen for changes.
+                        .AlterDate = SPIBase.DBDateZero ' Force mechanism to listen for changes.
                     End If
                     .LimitBytesPerMS = 0
                     .LimitPercentOfNet = 1.0
@@ -1029,11 +1029,11 @@ Done:
                     .ServiceConfigId = ServiceConfigId
                     .TimeoutSeconds = 0
                 End With
-                clsMELRADEXComConfig.s_DBConfig.AgentConfigs.AddAgentConfigsRow(cnactiveFs)
+                clsSPIComConfig.s_DBConfig.AgentConfigs.AddAgentConfigsRow(cnactiveFs)
                 cnactiveFs.AcceptChanges()
 
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                    cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Created default AgentConfigsRow ComputerName={0}", ComputerName), True, True)
+                If cSPI.cSPILog.LogIsActive Then
+                    cSPI.cSPILog.InsertMsg(String.Format("Created default AgentConfigsRow ComputerName={0}", ComputerName), True, True)
                 End If
             End If
 
@@ -1044,11 +1044,11 @@ Done:
             ' config rows.
             If (ConfigFlags And AgentConfig_Flags.UseAsConfiguration) = 0 _
               AndAlso EncryptionType <> ConnectionConfig.DefaultConfigEncryptionType Then
-                cnpassiveFs = clsMELRADEXComConfig.s_DBConfig.AgentConfigs.NewAgentConfigsRow
+                cnpassiveFs = clsSPIComConfig.s_DBConfig.AgentConfigs.NewAgentConfigsRow
                 With cnpassiveFs
                     .AccessName = AccessName
                     .AgentConfigId = Guid.NewGuid
-                    .AlterDate = MELRADEXBase.DBDateZero
+                    .AlterDate = SPIBase.DBDateZero
                     .AlterUser = "System"
                     .BindingType = BindingType
                     .EncryptionType = CInt(EncryptionType)
@@ -1060,10 +1060,10 @@ Done:
                     .ServiceConfigId = Me.ServiceConfigId
                     .TimeoutSeconds = 0
                 End With
-                clsMELRADEXComConfig.s_DBConfig.AgentConfigs.AddAgentConfigsRow(cnpassiveFs)
+                clsSPIComConfig.s_DBConfig.AgentConfigs.AddAgentConfigsRow(cnpassiveFs)
                 cnpassiveFs.AcceptChanges()
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                    cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Created config default AgentConfigsRow ComputerName={0}", ComputerName), True, True)
+                If cSPI.cSPILog.LogIsActive Then
+                    cSPI.cSPILog.InsertMsg(String.Format("Created config default AgentConfigsRow ComputerName={0}", ComputerName), True, True)
                 End If
             End If
 
@@ -1072,22 +1072,22 @@ Done:
             ' other computer, and every other program on the local machine, gets connection rows
             ' from the local service config.
             If ComputerNameUpper <> MachineName.LocalMachine.ComputerNameUpper _
-              OrElse cMELRADEX.MELRADEXProgramId <> MELRADEXBase.MELRADEXProgramIds.FSC _
-                AndAlso cMELRADEX.MELRADEXProgramId <> MELRADEXBase.MELRADEXProgramIds.FSN Then
+              OrElse cSPI.SPIProgramId <> SPIBase.SPIProgramIds.FSC _
+                AndAlso cSPI.SPIProgramId <> SPIBase.SPIProgramIds.FSN Then
 
                 Dim LocalServiceConfigId As Guid = Me.ServiceConfigId
                 ' The local machine's service config is created here if it is missing.
-                LocalServiceConfigId = clsMELRADEXComConfig.FindOrCreateServiceConfig2(MachineName.LocalMachine.ComputerName, False, "", AgentConfig_Flags.AllowExportLocally, BindingTypes.Tcp, EncryptionTypes.Default, 0, CType(0, Server_ServiceConfigsFlags)).ServiceConfigId
+                LocalServiceConfigId = clsSPIComConfig.FindOrCreateServiceConfig2(MachineName.LocalMachine.ComputerName, False, "", AgentConfig_Flags.AllowExportLocally, BindingTypes.Tcp, EncryptionTypes.Default, 0, CType(0, Server_ServiceConfigsFlags)).ServiceConfigId
 
                 ' Create default connections from the local machine to this computer.
 
                 If cnactiveFs IsNot Nothing Then
                     ' Create an AgentConnection to go with our matching AgentConfig
                     Dim newAgentConnectionRow As DBAgentConfig.AgentConnectionsRow
-                    newAgentConnectionRow = clsMELRADEXComConfig.s_DBConfig.AgentConnections.NewAgentConnectionsRow
+                    newAgentConnectionRow = clsSPIComConfig.s_DBConfig.AgentConnections.NewAgentConnectionsRow
                     With newAgentConnectionRow
                         .AccessName = AccessName
-                        .AlterDate = MELRADEXBase.DBDateZero
+                        .AlterDate = SPIBase.DBDateZero
                         .BestBytesPerMS = 0
                         .Compression = 0
                         .ConnectionId = Guid.NewGuid
@@ -1096,7 +1096,7 @@ Done:
                         .Latency = 0
                         .LimitBytesPerMS = 0
                         .LimitPercentOfNet = 1.0
-                        .PerformanceTestDate = MELRADEXBase.DBDateZero
+                        .PerformanceTestDate = SPIBase.DBDateZero
                         .Priority = 100
                         .RouteAgentConfigId = cnactiveFs.AgentConfigId
                         .RouteServiceConfigId = Me.ServiceConfigId
@@ -1104,12 +1104,12 @@ Done:
                         .SourceServiceConfigId = LocalServiceConfigId
                         .TimeoutSeconds = 0
                     End With
-                    clsMELRADEXComConfig.s_DBConfig.AgentConnections.AddAgentConnectionsRow(newAgentConnectionRow)
+                    clsSPIComConfig.s_DBConfig.AgentConnections.AddAgentConnectionsRow(newAgentConnectionRow)
                     ' This accepts changes for the whole AgentConnections table, not only the new
                     ' row.
-                    clsMELRADEXComConfig.s_DBConfig.AgentConnections.AcceptChanges()
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Created default AgentConnectionsRow from {0} to AccessName={1}, EncryptionType={2}",
+                    clsSPIComConfig.s_DBConfig.AgentConnections.AcceptChanges()
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg(String.Format("Created default AgentConnectionsRow from {0} to AccessName={1}, EncryptionType={2}",
                                                              MachineName.LocalMachine.ComputerName,
                                                              newAgentConnectionRow.AccessName, CType(cnactiveFs.EncryptionType, EncryptionTypes)), True, True)
                     End If
@@ -1118,10 +1118,10 @@ Done:
 
 
                 If cnpassiveFs IsNot Nothing Then
-                    Dim newAgentConnectionRow As DBAgentConfig.AgentConnectionsRow = clsMELRADEXComConfig.s_DBConfig.AgentConnections.NewAgentConnectionsRow
+                    Dim newAgentConnectionRow As DBAgentConfig.AgentConnectionsRow = clsSPIComConfig.s_DBConfig.AgentConnections.NewAgentConnectionsRow
                     With newAgentConnectionRow
                         .AccessName = AccessName
-                        .AlterDate = MELRADEXBase.DBDateZero
+                        .AlterDate = SPIBase.DBDateZero
                         .BestBytesPerMS = 0
                         .Compression = 0
                         .ConnectionId = Guid.NewGuid
@@ -1130,7 +1130,7 @@ Done:
                         .Latency = 0
                         .LimitBytesPerMS = 0
                         .LimitPercentOfNet = 1.0
-                        .PerformanceTestDate = MELRADEXBase.DBDateZero
+                        .PerformanceTestDate = SPIBase.DBDateZero
                         .Priority = 100
                         ' Connection Route through Agent Route
                         .RouteAgentConfigId = cnpassiveFs.AgentConfigId
@@ -1140,10 +1140,10 @@ Done:
                         .SourceServiceConfigId = LocalServiceConfigId
                         .TimeoutSeconds = 0
                     End With
-                    clsMELRADEXComConfig.s_DBConfig.AgentConnections.AddAgentConnectionsRow(newAgentConnectionRow)
-                    clsMELRADEXComConfig.s_DBConfig.AgentConnections.AcceptChanges()
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Created default AgentConnectionsRow from {0} to AccessName={1}, EncryptionType={2}",
+                    clsSPIComConfig.s_DBConfig.AgentConnections.AddAgentConnectionsRow(newAgentConnectionRow)
+                    clsSPIComConfig.s_DBConfig.AgentConnections.AcceptChanges()
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg(String.Format("Created default AgentConnectionsRow from {0} to AccessName={1}, EncryptionType={2}",
                                                              MachineName.LocalMachine.ComputerName,
                                                              newAgentConnectionRow.AccessName, CType(cnpassiveFs.EncryptionType, EncryptionTypes)), True, True)
                     End If
@@ -1163,10 +1163,10 @@ Done:
             End If
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEXExit(FirstCallId)
+            cSPI.SPIExit(FirstCallId)
         End Try
     End Sub
 
@@ -1193,8 +1193,8 @@ Done:
         Try
 
 
-            FirstCallId = cMELRADEX.MELRADEXEnter(ModuleName & "." & MethodInfo.GetCurrentMethod.Name,
-                                        MELRADEXBase.EnterExitTraceLevels.Low)
+            FirstCallId = cSPI.SPIEnter(ModuleName & "." & MethodInfo.GetCurrentMethod.Name,
+                                        SPIBase.EnterExitTraceLevels.Low)
             Me.AvailableConnectionConfigs.Clear()
             ' This local variable shadows the property, so the property is reached through Me.
             Dim AvailableConnectionConfigs As List(Of OutboundConnection) = (From c In Me.DestinationConfigs _
@@ -1205,14 +1205,14 @@ Done:
                 Me.AvailableConnectionConfigs.Add(DestExchangeConfig)
             End If
 
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                cMELRADEX.cMELRADEXLog.InsertMsg(Me.ToString, True, True)
+            If cSPI.cSPILog.LogIsActive Then
+                cSPI.cSPILog.InsertMsg(Me.ToString, True, True)
             End If
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEXExit(FirstCallId)
+            cSPI.SPIExit(FirstCallId)
         End Try
     End Sub
 
@@ -1225,11 +1225,11 @@ Done:
             ' This compares references, and only a real change is stored and logged.
             If value IsNot _CurrentConnectionConfig Then
                 _CurrentConnectionConfig = value
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then
+                If cSPI.cSPILog.LogIsActive Then
                     If _CurrentConnectionConfig Is Nothing Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("CurrentConnectionConfig on {0} changed to Nothing", Me.ComputerName), True, True)
+                        cSPI.cSPILog.InsertMsg(String.Format("CurrentConnectionConfig on {0} changed to Nothing", Me.ComputerName), True, True)
                     Else
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("CurrentConnectionConfig on {0} changed to {1} Port {2}, {3}, AgentConfigId={4}",
+                        cSPI.cSPILog.InsertMsg(String.Format("CurrentConnectionConfig on {0} changed to {1} Port {2}, {3}, AgentConfigId={4}",
                                                              Me.ComputerName,
                                                              _CurrentConnectionConfig.BindingType,
                                                              _CurrentConnectionConfig.PortResolved,
@@ -1251,14 +1251,14 @@ Done:
         Try
 
 
-            FirstCallId = cMELRADEX.MELRADEXEnter(ModuleName & "." & MethodInfo.GetCurrentMethod.Name,
-                                        MELRADEXBase.EnterExitTraceLevels.Low)
+            FirstCallId = cSPI.SPIEnter(ModuleName & "." & MethodInfo.GetCurrentMethod.Name,
+                                        SPIBase.EnterExitTraceLevels.Low)
             ' A nonzero Count converts to True.
             If Me.ListenPorts IsNot Nothing AndAlso Me.ListenPorts.Count Then
                 ' Highest priority is to listen on local named pipes, prior to connecting to destination.
                 _CurrentConnectionConfig = Me.ListenPorts(0)
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                    cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("CurrentConnectionConfig on {0} changed to {1} Port {2}, {3}, AgentConfigId={4}",
+                If cSPI.cSPILog.LogIsActive Then
+                    cSPI.cSPILog.InsertMsg(String.Format("CurrentConnectionConfig on {0} changed to {1} Port {2}, {3}, AgentConfigId={4}",
                                                          Me.ComputerName,
                                                          _CurrentConnectionConfig.BindingType,
                                                          _CurrentConnectionConfig.PortResolved,
@@ -1272,8 +1272,8 @@ Done:
                     ' Get default from AvailableConnectionConfigs, which puts the DestExchangeConfig last in line, after
                     ' locally defined connectionconfigs.
                     _CurrentConnectionConfig = AvailableConnectionConfigs(0)
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("CurrentConnectionConfig on {0} changed to {1} Port {2}, {3}, AgentConfigId={4}",
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg(String.Format("CurrentConnectionConfig on {0} changed to {1} Port {2}, {3}, AgentConfigId={4}",
                                                              Me.ComputerName,
                                                              _CurrentConnectionConfig.BindingType,
                                                              _CurrentConnectionConfig.PortResolved,
@@ -1284,10 +1284,10 @@ Done:
                 End If
             End If
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEXExit(FirstCallId)
+            cSPI.SPIExit(FirstCallId)
         End Try
     End Sub
     Public ReadOnly Property CurConnAccessName() As String
@@ -1304,7 +1304,7 @@ Done:
     Public Property CurConnLastDestFailureTime() As DateTime
         Get
             If CurrentConnectionConfig Is Nothing Then
-                Return MELRADEXBase.DBDateZero
+                Return SPIBase.DBDateZero
             Else
                 Return CurrentConnectionConfig.LastDestFailureTime
             End If
@@ -1426,10 +1426,10 @@ Done:
         Dim licstr As String
         Dim ConnSet As DBAgentConfig
 
-        Using MELRADEXReaderWriterWait.CreateReadLock(clsMELRADEXComConfig.s_LockDBAndConfig)
+        Using SPIReaderWriterWait.CreateReadLock(clsSPIComConfig.s_LockDBAndConfig)
             ' The export works on a copy, so the deletions below never reach the shared dataset.
             ' The read lock is held only while copying.
-            ConnSet = clsMELRADEXComConfig.s_DBConfig.Copy
+            ConnSet = clsSPIComConfig.s_DBConfig.Copy
         End Using
         ' The row keyed by the empty GUID is left out of the export.
         Dim ZeroSourceDatabase As DBAgentConfig.SourceDatabasesRow = _
@@ -1472,7 +1472,7 @@ Done:
         Next
         ConnSet.AcceptChanges()
 
-        SPIDBLib.MELRADEXAdoNet.ForceAllUTCTimes(ConnSet)
+        SPIDBLib.SPIAdoNet.ForceAllUTCTimes(ConnSet)
 
         ' Now let's build the public key
         RSA = New System.Security.Cryptography.RSACryptoServiceProvider
@@ -1488,8 +1488,8 @@ Done:
             cWriter.Flush()
             licstr = cWriter.GetStringBuilder.ToString
         End Using
-        Using clsMELRADEXLicense As New MELRADEXLicense(cMELRADEX)
-            Dim cSigning As New MELRADEXCrypto.Signing
+        Using clsSPILicense As New SPILicense(cSPI)
+            Dim cSigning As New SPICrypto.Signing
             ' The signature is computed over XML that already contains the public key written
             ' above.
             licstr = cSigning.SignXmlDocument(licstr, RSA.ToXmlString(True))

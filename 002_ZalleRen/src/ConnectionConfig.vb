@@ -6,10 +6,10 @@ Imports System.ServiceModel
 Imports System.Text
 Imports System.Windows
 Imports SPIDBLib
-Imports MELRADEXLicenseLib
-Imports MELRADEXStdBaseLib
-Imports MELRADEXStdBaseWLib
-Imports MELRADEXStdEnumLib
+Imports SPILicenseLib
+Imports SPIStdBaseLib
+Imports SPIStdBaseWLib
+Imports SPIStdEnumLib
 
 ''' <summary>
 ''' Settings of one connection. Agent-level values come from an AgentConfigsRow. When an
@@ -49,18 +49,18 @@ Public Class ConnectionConfig
 			If _DisplayEncryptionTypes Is Nothing Then
 				_DisplayEncryptionTypes = New SortedDictionary(Of MFTEnums.EncryptionTypes, String)
 				With _DisplayEncryptionTypes
-					.Add(MFTEnums.EncryptionTypes.PlainText, MELRADEX_Msg(5730) & Environment.NewLine & MELRADEX_Msg(5731)) 'No Encryption - fastest alternative (least secure).
-					.Add(MFTEnums.EncryptionTypes.Cert_Des_RsaSender2048_SignatureFirst, MELRADEX_Msg(5733) & Environment.NewLine & MELRADEX_Msg(4595) & MELRADEX_Msg(5734)) 'Industry standard for communicating securely with a secure web Server (HTTPS prefix).
-					.Add(MFTEnums.EncryptionTypes.Cert_Rij256_RsaSender2048_SignatureFirst, MELRADEX_Msg(4596) & Environment.NewLine & MELRADEX_Msg(4597) & MELRADEX_Msg(5734)) 'Better encryption
-					.Add(MFTEnums.EncryptionTypes.Cert_Rij256_RsaSender2048_SecurePassword, MELRADEX_Msg(4598) & Environment.NewLine & MELRADEX_Msg(4599) & MELRADEX_Msg(5734)) 'Similar to above but encrypts again with a user provided password (move slower).
-					.Add(MFTEnums.EncryptionTypes.Cert_Rij256_RsaSender2048_HashedPassword, MELRADEX_Msg(4600) & Environment.NewLine & MELRADEX_Msg(4601) & MELRADEX_Msg(5734)) 'Similar to above but authenticates the message with a hashed password(moves slower). 
-					.Add(MFTEnums.EncryptionTypes.Sign_Rij256_RsaSender2048_SignatureFirst, MELRADEX_Msg(4602) & Environment.NewLine & MELRADEX_Msg(4603) & MELRADEX_Msg(5734)) 'Similar to above but signs the message first (stronger).
-					.Add(MFTEnums.EncryptionTypes.Sign_Rij256_RsaSender2048_SecurePassword, MELRADEX_Msg(4604) & Environment.NewLine & MELRADEX_Msg(4605) & MELRADEX_Msg(5734)) 'Similar to above but encrypts again with a user provided password. 
-					.Add(MFTEnums.EncryptionTypes.Sign_Rij256_RsaSender2048_HashedPassword, MELRADEX_Msg(4606) & Environment.NewLine & MELRADEX_Msg(4607) & MELRADEX_Msg(5734)) 'Similar to above but authenticates the message with a hashed password. Most secure option available.
-					.Add(MFTEnums.EncryptionTypes.Cert_Des_DssSender1024_SignatureLast, MELRADEX_Msg(4608) & Environment.NewLine & MELRADEX_Msg(4609) & MELRADEX_Msg(5734))
-					.Add(MFTEnums.EncryptionTypes.TLS, MELRADEX_Msg(5735) & Environment.NewLine & MELRADEX_Msg(5736) & MELRADEX_Msg(5737))
-					.Add(MFTEnums.EncryptionTypes.WindowsDefaults, MELRADEX_Msg(5738) & Environment.NewLine & MELRADEX_Msg(5731))
-					.Add(MFTEnums.EncryptionTypes.DoNotSend, MELRADEX_Msg(4203) & Environment.NewLine & MELRADEX_Msg(4610) & MELRADEX_Msg(6944))
+					.Add(MFTEnums.EncryptionTypes.PlainText, SPI_Msg(5730) & Environment.NewLine & SPI_Msg(5731)) 'No Encryption - fastest alternative (least secure).
+					.Add(MFTEnums.EncryptionTypes.Cert_Des_RsaSender2048_SignatureFirst, SPI_Msg(5733) & Environment.NewLine & SPI_Msg(4595) & SPI_Msg(5734)) 'Industry standard for communicating securely with a secure web Server (HTTPS prefix).
+					.Add(MFTEnums.EncryptionTypes.Cert_Rij256_RsaSender2048_SignatureFirst, SPI_Msg(4596) & Environment.NewLine & SPI_Msg(4597) & SPI_Msg(5734)) 'Better encryption
+					.Add(MFTEnums.EncryptionTypes.Cert_Rij256_RsaSender2048_SecurePassword, SPI_Msg(4598) & Environment.NewLine & SPI_Msg(4599) & SPI_Msg(5734)) 'Similar to above but encrypts again with a user provided password (move slower).
+					.Add(MFTEnums.EncryptionTypes.Cert_Rij256_RsaSender2048_HashedPassword, SPI_Msg(4600) & Environment.NewLine & SPI_Msg(4601) & SPI_Msg(5734)) 'Similar to above but authenticates the message with a hashed password(moves slower). 
+					.Add(MFTEnums.EncryptionTypes.Sign_Rij256_RsaSender2048_SignatureFirst, SPI_Msg(4602) & Environment.NewLine & SPI_Msg(4603) & SPI_Msg(5734)) 'Similar to above but signs the message first (stronger).
+					.Add(MFTEnums.EncryptionTypes.Sign_Rij256_RsaSender2048_SecurePassword, SPI_Msg(4604) & Environment.NewLine & SPI_Msg(4605) & SPI_Msg(5734)) 'Similar to above but encrypts again with a user provided password. 
+					.Add(MFTEnums.EncryptionTypes.Sign_Rij256_RsaSender2048_HashedPassword, SPI_Msg(4606) & Environment.NewLine & SPI_Msg(4607) & SPI_Msg(5734)) 'Similar to above but authenticates the message with a hashed password. Most secure option available.
+					.Add(MFTEnums.EncryptionTypes.Cert_Des_DssSender1024_SignatureLast, SPI_Msg(4608) & Environment.NewLine & SPI_Msg(4609) & SPI_Msg(5734))
+					.Add(MFTEnums.EncryptionTypes.TLS, SPI_Msg(5735) & Environment.NewLine & SPI_Msg(5736) & SPI_Msg(5737))
+					.Add(MFTEnums.EncryptionTypes.WindowsDefaults, SPI_Msg(5738) & Environment.NewLine & SPI_Msg(5731))
+					.Add(MFTEnums.EncryptionTypes.DoNotSend, SPI_Msg(4203) & Environment.NewLine & SPI_Msg(4610) & SPI_Msg(6944))
 				End With
 			End If
 			Return _DisplayEncryptionTypes
@@ -68,11 +68,11 @@ Public Class ConnectionConfig
 	End Property
 	Public Shared Function EncryptionShortName(EncryptionType As MFTEnums.EncryptionTypes) As String
 		If EncryptionType = MFTEnums.EncryptionTypes.TLS Then
-			Return MELRADEX_Msg(6946)	'TLS
+			Return SPI_Msg(6946)	'TLS
 		ElseIf EncryptionType = MFTEnums.EncryptionTypes.WindowsDefaults Or EncryptionType = MFTEnums.EncryptionTypes.PlainText Then
-			Return MELRADEX_Msg(6947)	'Windows Defaults
+			Return SPI_Msg(6947)	'Windows Defaults
 		ElseIf EncryptionType = MFTEnums.EncryptionTypes.DoNotSend Then
-			Return MELRADEX_Msg(6945)	'No Encryption
+			Return SPI_Msg(6945)	'No Encryption
 		End If
 		Return EncryptionType.ToString
 	End Function
@@ -80,10 +80,10 @@ Public Class ConnectionConfig
 	''' <summary>
 	''' DBDateZero means no failure has been recorded.
 	''' </summary>
-	Public Property LastDestFailureTime As Date = MELRADEXBase.DBDateZero
+	Public Property LastDestFailureTime As Date = SPIBase.DBDateZero
 	Public ReadOnly Property PortDescription As String
 		Get
-			Return m_ServiceConfig.clsMELRADEXComConfig.PortDescription
+			Return m_ServiceConfig.clsSPIComConfig.PortDescription
 		End Get
 	End Property
 	''' <summary>
@@ -152,7 +152,7 @@ Public Class ConnectionConfig
 	Public Property PerformanceTestDate As Date
 		Get
 			If _AgentConnection Is Nothing Then
-				Return MELRADEXBase.DBDateZero
+				Return SPIBase.DBDateZero
 			Else
 				Return AgentConnection.PerformanceTestDate
 			End If
@@ -216,7 +216,7 @@ Public Class ConnectionConfig
 
 	Friend Property AgentConfigsRow As DBAgentConfig.AgentConfigsRow
 		Get
-			Using MELRADEXReaderWriterWait.CreateReadLock(m_ServiceConfig.clsMELRADEXComConfig.s_LockDBAndConfig)
+			Using SPIReaderWriterWait.CreateReadLock(m_ServiceConfig.clsSPIComConfig.s_LockDBAndConfig)
 				If _AgentConfigsRow Is Nothing OrElse _AgentConfigsRow.RowState = DataRowState.Deleted OrElse _AgentConfigsRow.RowState = DataRowState.Detached Then
 					Return _LastAgentConfigRow
 				Else
@@ -228,19 +228,19 @@ Public Class ConnectionConfig
 			' The copy is refreshed only when a non-null row is set and the DB config exists.
 			' Setting Nothing keeps the previous copy, so reads keep returning the last known
 			' values.
-			Using MELRADEXReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsMELRADEXComConfig.s_LockDBAndConfig)
+			Using SPIReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsSPIComConfig.s_LockDBAndConfig)
 				_AgentConfigsRow = value
-				If value IsNot Nothing AndAlso m_ServiceConfig.clsMELRADEXComConfig.s_DBConfig IsNot Nothing Then
-					_LastAgentConfigRow = m_ServiceConfig.clsMELRADEXComConfig.s_DBConfig.AgentConfigs.NewAgentConfigsRow
-					MELRADEXAdoNet.CopyDataRow(m_ServiceConfig.clsMELRADEXComConfig.s_DBConfig.AgentConfigs, value, _LastAgentConfigRow)
+				If value IsNot Nothing AndAlso m_ServiceConfig.clsSPIComConfig.s_DBConfig IsNot Nothing Then
+					_LastAgentConfigRow = m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs.NewAgentConfigsRow
+					SPIAdoNet.CopyDataRow(m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs, value, _LastAgentConfigRow)
 				End If
 			End Using
 			' This runs after the write lock is released; the getter takes its own read lock.
-			If cMELRADEX.cMELRADEXLog.LogIsActive Then
+			If cSPI.cSPILog.LogIsActive Then
 				If AgentConfigsRow IsNot Nothing Then
-					cMELRADEX.cMELRADEXLog.InsertMsg($"m_AgentConfigsRow: ComputerName={m_ServiceConfig.ComputerName}, AgentConfigId={AgentConfigsRow.AgentConfigId}, AccessName={AgentConfigsRow.AccessName}", True, True)
+					cSPI.cSPILog.InsertMsg($"m_AgentConfigsRow: ComputerName={m_ServiceConfig.ComputerName}, AgentConfigId={AgentConfigsRow.AgentConfigId}, AccessName={AgentConfigsRow.AccessName}", True, True)
 				Else
-					cMELRADEX.cMELRADEXLog.InsertMsg($"m_AgentConfigsRow: ComputerName={m_ServiceConfig.ComputerName}, set to Nothing", True, True)
+					cSPI.cSPILog.InsertMsg($"m_AgentConfigsRow: ComputerName={m_ServiceConfig.ComputerName}, set to Nothing", True, True)
 				End If
 			End If
 		End Set
@@ -249,9 +249,9 @@ Public Class ConnectionConfig
 	Private Sub LoadAgentConfigsRow()
 		Dim TraceLevel As Integer
 		Try
-			TraceLevel = cMELRADEX.MELRADEXEnter(ModuleName & "." & System.Reflection.MethodBase.GetCurrentMethod.Name, MELRADEXBase.EnterExitTraceLevels.Loops)
+			TraceLevel = cSPI.SPIEnter(ModuleName & "." & System.Reflection.MethodBase.GetCurrentMethod.Name, SPIBase.EnterExitTraceLevels.Loops)
 
-			Using MELRADEXReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsMELRADEXComConfig.s_LockDBAndConfig)
+			Using SPIReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsSPIComConfig.s_LockDBAndConfig)
 				' The check and the replacement happen under one write lock. The assignment below
 				' goes through the setter, which takes the write lock again, so the lock must
 				' accept a second write lock from the same thread.
@@ -261,24 +261,24 @@ Public Class ConnectionConfig
 					' table with a new id still matches; the first such row wins. Other bindings
 					' must keep the same AgentConfigId.
 					If _LastAgentConfigRow.BindingType = MFTEnums.BindingTypes.NamedPipe Then
-						LastAgentConfigsRow = (From a As DBAgentConfig.AgentConfigsRow In m_ServiceConfig.clsMELRADEXComConfig.s_DBConfig.AgentConfigs Where a.BindingType = MFTEnums.BindingTypes.NamedPipe Select a).FirstOrDefault
+						LastAgentConfigsRow = (From a As DBAgentConfig.AgentConfigsRow In m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs Where a.BindingType = MFTEnums.BindingTypes.NamedPipe Select a).FirstOrDefault
 					Else
-						LastAgentConfigsRow = (From a As DBAgentConfig.AgentConfigsRow In m_ServiceConfig.clsMELRADEXComConfig.s_DBConfig.AgentConfigs Where a.AgentConfigId = _LastAgentConfigRow.AgentConfigId Select a).FirstOrDefault
+						LastAgentConfigsRow = (From a As DBAgentConfig.AgentConfigsRow In m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs Where a.AgentConfigId = _LastAgentConfigRow.AgentConfigId Select a).FirstOrDefault
 					End If
 					' If no row is found, the old reference is kept and the getter keeps serving
 					' the detached copy.
 					If LastAgentConfigsRow Is Nothing Then
-						If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg($"AgentConfigsRow not found for AgentConfigId={_LastAgentConfigRow.AgentConfigId}", True, True)
+						If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg($"AgentConfigsRow not found for AgentConfigId={_LastAgentConfigRow.AgentConfigId}", True, True)
 						Return
 					End If
 					AgentConfigsRow = LastAgentConfigsRow
 				End If
 			End Using
 		Catch ex As Exception
-			MELRADEX_AssertErrAttach(ex, "", "")
+			SPI_AssertErrAttach(ex, "", "")
 			Throw
 		Finally
-			cMELRADEX.MELRADEXExit(TraceLevel)
+			cSPI.SPIExit(TraceLevel)
 		End Try
 	End Sub
 
@@ -298,7 +298,7 @@ Public Class ConnectionConfig
 			' Setting Nothing leaves _AgentConnectionId unchanged. The next read of
 			' AgentConnection then looks the row up again by that id, so clearing is not sticky
 			' while the row still exists.
-			Using MELRADEXReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsMELRADEXComConfig.s_LockDBAndConfig)
+			Using SPIReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsSPIComConfig.s_LockDBAndConfig)
 				_AgentConnection = value
 				If _AgentConnection IsNot Nothing Then
 					_AgentConnectionId = _AgentConnection.ConnectionId
@@ -316,21 +316,21 @@ Public Class ConnectionConfig
 	''' </summary>
 	Friend Sub LoadAgentConnection()
 		Try
-			Using MELRADEXReaderWriterWait.CreateReadLock(m_ServiceConfig.clsMELRADEXComConfig.s_LockDBAndConfig)
+			Using SPIReaderWriterWait.CreateReadLock(m_ServiceConfig.clsSPIComConfig.s_LockDBAndConfig)
 				If _AgentConnection IsNot Nothing AndAlso _AgentConnection.RowState <> DataRowState.Deleted AndAlso _AgentConnection.RowState <> DataRowState.Detached Then
 					Return
 				End If
 			End Using
-			Using MELRADEXReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsMELRADEXComConfig.s_LockDBAndConfig)
+			Using SPIReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsSPIComConfig.s_LockDBAndConfig)
 				If _AgentConnection Is Nothing OrElse _AgentConnection.RowState = DataRowState.Deleted OrElse _AgentConnection.RowState = DataRowState.Detached Then
-					_AgentConnection = (From c As DBAgentConfig.AgentConnectionsRow In m_ServiceConfig.clsMELRADEXComConfig.s_DBConfig.AgentConnections Where c.ConnectionId = _AgentConnectionId Select c).FirstOrDefault
+					_AgentConnection = (From c As DBAgentConfig.AgentConnectionsRow In m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConnections Where c.ConnectionId = _AgentConnectionId Select c).FirstOrDefault
 					If _AgentConnection IsNot Nothing Then
 						_AgentConnectionId = _AgentConnection.ConnectionId
 					End If
 				End If
 			End Using
 		Catch ex As Exception
-			MELRADEX_AssertErrAttach(ex, "", "")
+			SPI_AssertErrAttach(ex, "", "")
 			Throw
 		End Try
 	End Sub
@@ -508,13 +508,13 @@ Public Class ConnectionConfig
 			Return AgentConfigsRow.Flags And MFTEnums.AgentConfig_Flags.AnnounceDiscovery
 		End Get
 		Set(value As Boolean)
-			Using MELRADEXReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsMELRADEXComConfig.s_LockDBAndConfig)
+			Using SPIReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsSPIComConfig.s_LockDBAndConfig)
 				If value = True Then
 					AgentConfigsRow.Flags = AgentConfigsRow.Flags Or MFTEnums.AgentConfig_Flags.AnnounceDiscovery
 				Else
 					AgentConfigsRow.Flags = AgentConfigsRow.Flags And Not MFTEnums.AgentConfig_Flags.AnnounceDiscovery
 				End If
-				MELRADEXAdoNet.VerifyRowChanged(Nothing, m_ServiceConfig.clsMELRADEXComConfig.s_DBConfig.AgentConfigs, AgentConfigsRow)
+				SPIAdoNet.VerifyRowChanged(Nothing, m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs, AgentConfigsRow)
 			End Using
 			OnPropertyChanged("AnnounceDiscovery")
 			OnPropertyChanged("ListDisplay")
@@ -525,13 +525,13 @@ Public Class ConnectionConfig
 			Return AgentConfigsRow.Flags And MFTEnums.AgentConfig_Flags.UseForConfiguration
 		End Get
 		Set(value As Boolean)
-			Using MELRADEXReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsMELRADEXComConfig.s_LockDBAndConfig)
+			Using SPIReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsSPIComConfig.s_LockDBAndConfig)
 				If value = True Then
 					AgentConfigsRow.Flags = AgentConfigsRow.Flags Or MFTEnums.AgentConfig_Flags.UseForConfiguration
 				Else
 					AgentConfigsRow.Flags = AgentConfigsRow.Flags And Not MFTEnums.AgentConfig_Flags.UseForConfiguration
 				End If
-				MELRADEXAdoNet.VerifyRowChanged(Nothing, m_ServiceConfig.clsMELRADEXComConfig.s_DBConfig.AgentConfigs, AgentConfigsRow)
+				SPIAdoNet.VerifyRowChanged(Nothing, m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs, AgentConfigsRow)
 			End Using
 			OnPropertyChanged("UseForConfiguration")
 			OnPropertyChanged("ListDisplay")
@@ -542,13 +542,13 @@ Public Class ConnectionConfig
 			Return AgentConfigsRow.Flags And MFTEnums.AgentConfig_Flags.OmitAsDefaultConnection
 		End Get
 		Set(value As Boolean)
-			Using MELRADEXReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsMELRADEXComConfig.s_LockDBAndConfig)
+			Using SPIReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsSPIComConfig.s_LockDBAndConfig)
 				If value = True Then
 					AgentConfigsRow.Flags = AgentConfigsRow.Flags Or MFTEnums.AgentConfig_Flags.OmitAsDefaultConnection
 				Else
 					AgentConfigsRow.Flags = AgentConfigsRow.Flags And Not MFTEnums.AgentConfig_Flags.OmitAsDefaultConnection
 				End If
-				MELRADEXAdoNet.VerifyRowChanged(Nothing, m_ServiceConfig.clsMELRADEXComConfig.s_DBConfig.AgentConfigs, AgentConfigsRow)
+				SPIAdoNet.VerifyRowChanged(Nothing, m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs, AgentConfigsRow)
 			End Using
 			OnPropertyChanged("OmitAsDefaultConnection")
 			OnPropertyChanged("ListDisplay")
@@ -610,13 +610,13 @@ Public Class ConnectionConfig
 			Return AgentConfigsRow.BindingType = MFTEnums.BindingTypes.NetTcp
 		End Get
 		Set(value As Boolean)
-			Using MELRADEXReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsMELRADEXComConfig.s_LockDBAndConfig)
+			Using SPIReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsSPIComConfig.s_LockDBAndConfig)
 				If value Then
 					AgentConfigsRow.BindingType = MFTEnums.BindingTypes.NetTcp
 				Else
 					AgentConfigsRow.BindingType = MFTEnums.BindingTypes.WSDualHttp
 				End If
-				MELRADEXAdoNet.VerifyRowChanged(Nothing, m_ServiceConfig.clsMELRADEXComConfig.s_DBConfig.AgentConfigs, AgentConfigsRow)
+				SPIAdoNet.VerifyRowChanged(Nothing, m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs, AgentConfigsRow)
 			End Using
 			OnPropertyChanged("IsNetTcp")
 			OnPropertyChanged("IsWSDualHttp")
@@ -628,13 +628,13 @@ Public Class ConnectionConfig
 			Return AgentConfigsRow.BindingType = MFTEnums.BindingTypes.WSDualHttp
 		End Get
 		Set(value As Boolean)
-			Using MELRADEXReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsMELRADEXComConfig.s_LockDBAndConfig)
+			Using SPIReaderWriterWait.CreateWriteLock(m_ServiceConfig.clsSPIComConfig.s_LockDBAndConfig)
 				If value Then
 					AgentConfigsRow.BindingType = MFTEnums.BindingTypes.WSDualHttp
 				Else
 					AgentConfigsRow.BindingType = MFTEnums.BindingTypes.NetTcp
 				End If
-				MELRADEXAdoNet.VerifyRowChanged(Nothing, m_ServiceConfig.clsMELRADEXComConfig.s_DBConfig.AgentConfigs, AgentConfigsRow)
+				SPIAdoNet.VerifyRowChanged(Nothing, m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs, AgentConfigsRow)
 			End Using
 			OnPropertyChanged("IsNetTcp")
 			OnPropertyChanged("IsWSDualHttp")
@@ -713,7 +713,7 @@ Public Class ConnectionConfig
 			Return AgentConfigsRow.PortNumber
 		End Get
 		Set(value As Integer)
-			If value = 0 Then value = m_ServiceConfig.clsMELRADEXComConfig.DefaultTCPPort
+			If value = 0 Then value = m_ServiceConfig.clsSPIComConfig.DefaultTCPPort
 			If value <> AgentConfigsRow.PortNumber Then
 				AgentConfigsRow.PortNumber = value
 				OnPropertyChanged("Port")
@@ -731,7 +731,7 @@ Public Class ConnectionConfig
 			Dim ResolvedPort = Me.Port
 			If ResolvedPort = 0 Then
 				If IsNetTcp Then
-					ResolvedPort = m_ServiceConfig.clsMELRADEXComConfig.DefaultTCPPort
+					ResolvedPort = m_ServiceConfig.clsSPIComConfig.DefaultTCPPort
 				Else
 					ResolvedPort = 80
 				End If
@@ -753,15 +753,15 @@ Public Class ConnectionConfig
 			End If
 		End Set
 	End Property
-	Public Property ProductId As MELRADEXBase.ProductIds
+	Public Property ProductId As SPIBase.ProductIds
 		Get
 			' A null or None ProductId falls back to the product of the communication config.
-			If AgentConfigsRow.IsProductIdNull OrElse AgentConfigsRow.ProductId = MELRADEXBase.ProductIds.None Then
-				Return m_ServiceConfig.clsMELRADEXComConfig.ProductId
+			If AgentConfigsRow.IsProductIdNull OrElse AgentConfigsRow.ProductId = SPIBase.ProductIds.None Then
+				Return m_ServiceConfig.clsSPIComConfig.ProductId
 			End If
 			Return AgentConfigsRow.ProductId
 		End Get
-		Set(value As MELRADEXBase.ProductIds)
+		Set(value As SPIBase.ProductIds)
 			If value <> AgentConfigsRow.ProductId Then
 				AgentConfigsRow.ProductId = value
 				OnPropertyChanged("ProductId")
@@ -809,11 +809,11 @@ Public Class ConnectionConfig
 	''' </summary>
 	Public Function BaseAddrList() As List(Of Uri)
 		Dim Uris = New List(Of Uri)
-		If m_ServiceConfig.clsMELRADEXComConfig.UseAllAdapters OrElse BindingType = MFTEnums.BindingTypes.NamedPipe Then
+		If m_ServiceConfig.clsSPIComConfig.UseAllAdapters OrElse BindingType = MFTEnums.BindingTypes.NamedPipe Then
 			Uris.Add(BaseUri())
 		Else
 			Dim allNetworkAdapters = NetworkInterface.GetAllNetworkInterfaces
-			Dim listenAdapterList = m_ServiceConfig.clsMELRADEXComConfig.ListenAdapterList
+			Dim listenAdapterList = m_ServiceConfig.clsSPIComConfig.ListenAdapterList
 			Dim Done As New HashSet(Of String)
 			For Each dbAdapter In listenAdapterList
 				Dim NetAdapter = (From i As NetworkInterface In allNetworkAdapters Where i.Id = dbAdapter.AdapterId Select i).FirstOrDefault
@@ -845,7 +845,7 @@ Public Class ConnectionConfig
 						msgb.Append(Environment.NewLine)
 						msgb.AppendFormat("Returning IP Address={0}", IpAddress)
 					End If
-					If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(msgb.ToString, True, True)
+					If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(msgb.ToString, True, True)
 				End If
 			Next
 		End If
@@ -866,7 +866,7 @@ Public Class ConnectionConfig
 				End If
 			End If
 			If Addr Is Nothing Then
-				Dim addresses = m_ServiceConfig.clsMELRADEXComConfig.FindOrCreateServiceConfig(MachineName.LocalMachine.ComputerName, "", MFTEnums.AgentConfig_Flags.ListenPort, MFTEnums.BindingTypes.NetTcp, MFTEnums.EncryptionTypes.PlainText, 0, MFTEnums.Server_ServiceConfigsFlags.None).SendIPAddresses
+				Dim addresses = m_ServiceConfig.clsSPIComConfig.FindOrCreateServiceConfig(MachineName.LocalMachine.ComputerName, "", MFTEnums.AgentConfig_Flags.ListenPort, MFTEnums.BindingTypes.NetTcp, MFTEnums.EncryptionTypes.PlainText, 0, MFTEnums.Server_ServiceConfigsFlags.None).SendIPAddresses
 				If addresses.Count > 0 Then
 					IPAddress.TryParse(addresses(0), Addr)
 				End If
@@ -897,7 +897,7 @@ Public Class ConnectionConfig
 				Me.AgentConnection.AccessName = ServiceConfig.ComputerName
 			End If
 		End If
-		If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("New: " & ToString, True, True)
+		If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("New: " & ToString, True, True)
 	End Sub
 
 	'
@@ -922,7 +922,7 @@ Public Class ConnectionConfig
 		Try
 			BaseAddr = BaseUri().ToString
 		Catch ex As Exception
-			BaseAddr = MELRADEX_Msg(5739) '<Hostname not yet known>
+			BaseAddr = SPI_Msg(5739) '<Hostname not yet known>
 		End Try
 
 		Dim text = $"ConnectionConfig BindingType={BindingType.ToString}, AccessName={AccessName}, Port={Port}, PortResolved={PortResolved}{Environment.NewLine}" _
@@ -945,10 +945,10 @@ Public Class ConnectionConfig
 	Public ReadOnly Property ListDisplay As String
 		Get
 			If Len(AccessName) = 0 Then
-				Return MELRADEX_Msg(4859)	'<Access Name not set>
+				Return SPI_Msg(4859)	'<Access Name not set>
 			ElseIf BindingType = MFTEnums.BindingTypes.NamedPipe Then
 				'Named pipes only allow access to services on the current machine.
-				Return String.Format(MELRADEX_Msg(4860), AccessName, BindingTypeShortName)
+				Return String.Format(SPI_Msg(4860), AccessName, BindingTypeShortName)
 			End If
 			Dim EncName = EncryptionShortName(EncryptionType)
 			Return $"{AccessName}, {BindingTypeShortName} Port={PortResolved} {EncName} "

@@ -4,12 +4,12 @@ Imports System.ServiceModel.Description
 Imports System.ServiceModel.Security
 Imports System.Text
 Imports System.Reflection
-Imports MELRADEXStdBaseLib.MELRADEXBase
-Imports MELRADEXStdEnumLib
-Imports MELRADEXStdEnumLib.MFTEnums
+Imports SPIStdBaseLib.SPIBase
+Imports SPIStdEnumLib
+Imports SPIStdEnumLib.MFTEnums
 Imports System.Net.Security
 
-Partial Public Class MELRADEXComConfig
+Partial Public Class SPIComConfig
     Implements IDisposable
 
     ''' <summary>
@@ -43,13 +43,13 @@ Partial Public Class MELRADEXComConfig
         Dim oWS2007HttpBinding As WS2007HttpBinding
 
         ' Checked before the Try, so an uninitialized source throws without a matching
-        ' MELRADEXEnter and MELRADEXExit pair and without an ErrAttach entry.
-        If MELRADEXCommonSource.IsMELRADEXCommonInitialized = False Then
+        ' SPIEnter and SPIExit pair and without an ErrAttach entry.
+        If SPIBaseSource.IsSPICommonInitialized = False Then
             Throw New ApplicationException("InitServiceConfig was not called.")
         End If
 
         Try
-            iEnterMark = MELRADEXCommonSource.cMELRADEX.MELRADEXEnter("MELRADEXComConfig.CreateBinding", EnterExitTraceLevels.Detail)
+            iEnterMark = SPIBaseSource.cSPI.SPIEnter("SPIComConfig.CreateBinding", EnterExitTraceLevels.Detail)
 
             ' Only 0 means "default". Negative values pass through unchanged to the size
             ' settings below.
@@ -112,8 +112,8 @@ Partial Public Class MELRADEXComConfig
                         ' Close and open timeouts are fixed at one minute and do not follow
                         ' TimeoutSeconds. Only SendTimeout uses the clamped value.
                         .CloseTimeout = New TimeSpan(0, 1, 0)
-                        If MELRADEXCommonSource.cMELRADEX.MELRADEXProgramId = MELRADEXProgramIds.MFTWCFUnitTestsDB _
-                        OrElse MELRADEXCommonSource.cMELRADEX.MELRADEXProgramId = MELRADEXProgramIds.MFTWCFServiceDB Then
+                        If SPIBaseSource.cSPI.SPIProgramId = SPIProgramIds.MFTWCFUnitTestsDB _
+                        OrElse SPIBaseSource.cSPI.SPIProgramId = SPIProgramIds.MFTWCFServiceDB Then
                             .MaxConnections = 20000
                         Else
                             .MaxConnections = 100
@@ -175,14 +175,14 @@ Partial Public Class MELRADEXComConfig
                         .SendTimeout = oOpenCloseSendTimeout
                         ' Runs after the regular timeout assignments so the debug values win.
                         ' Moving it earlier would let them be overwritten.
-                        If MELRADEXCommonSource.cMELRADEX.DebugMode Then
+                        If SPIBaseSource.cSPI.DebugMode Then
                             .SendTimeout = New TimeSpan(0, 5, 0)
                             .OpenTimeout = New TimeSpan(0, 5, 0)
                             .CloseTimeout = New TimeSpan(0, 5, 0)
                         End If
                         ' Built only when logging is active, so the string work costs nothing
                         ' otherwise.
-                        If MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.LogIsActive Then
+                        If SPIBaseSource.cSPI.cSPILog.LogIsActive Then
                             Dim sb As New StringBuilder(4096)
                             sb.Append("NetTcpBinding ")
                             sb.AppendFormat("OpenTimeout={0}", .OpenTimeout)
@@ -245,7 +245,7 @@ Partial Public Class MELRADEXComConfig
                                     End If
                                 End If
                             End If
-                            MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.InsertMsg(sb.ToString, True, True)
+                            SPIBaseSource.cSPI.cSPILog.InsertMsg(sb.ToString, True, True)
                         End If
                     End With
                     ' The federation variant reuses the TCP settings, then swaps the encoder
@@ -279,8 +279,8 @@ Partial Public Class MELRADEXComConfig
                                 ' Replace the original text encoding element
                                 ' with the new one.
                                 oCustomBinding.Elements(iCtr) = oBinaryEncodingBindingElement
-                                If MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                    MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.InsertMsg("Binding altered to Mtom", True, True)
+                                If SPIBaseSource.cSPI.cSPILog.LogIsActive Then
+                                    SPIBaseSource.cSPI.cSPILog.InsertMsg("Binding altered to Mtom", True, True)
                                 End If
                             End If
 
@@ -319,7 +319,7 @@ Partial Public Class MELRADEXComConfig
                             .Security.Message.AlgorithmSuite = oSecurityAlgorithmSuite
                         End If
                         .Security.Transport.ClientCredentialType = HttpClientCredentialType.Windows
-                        If MELRADEXCommonSource.cMELRADEX.DebugMode Then
+                        If SPIBaseSource.cSPI.DebugMode Then
                             .SendTimeout = New TimeSpan(0, 5, 0)
                             .OpenTimeout = New TimeSpan(0, 5, 0)
                         End If
@@ -352,7 +352,7 @@ Partial Public Class MELRADEXComConfig
                             .Security.Message.AlgorithmSuite = oSecurityAlgorithmSuite
                         End If
                         .Security.Message.ClientCredentialType = MessageCredentialType.Windows
-                        If MELRADEXCommonSource.cMELRADEX.DebugMode Then
+                        If SPIBaseSource.cSPI.DebugMode Then
                             .SendTimeout = New TimeSpan(0, 5, 0)
                             .OpenTimeout = New TimeSpan(0, 5, 0)
                         End If
@@ -382,7 +382,7 @@ Partial Public Class MELRADEXComConfig
                         End With
                         ' Debug mode doubles the receive timeout to 30 minutes instead of
                         ' overriding it after the fact.
-                        If MELRADEXCommonSource.cMELRADEX.DebugMode = False Then
+                        If SPIBaseSource.cSPI.DebugMode = False Then
                             .ReceiveTimeout = TimeSpan.FromMinutes(15)
                         Else
                             .ReceiveTimeout = TimeSpan.FromMinutes(30)
@@ -403,7 +403,7 @@ Partial Public Class MELRADEXComConfig
                         ' this test fails only when the configured default is 10 minutes or
                         ' more. In that case the configured timeouts are kept even in debug
                         ' mode.
-                        If MELRADEXCommonSource.cMELRADEX.DebugMode AndAlso oOpenCloseSendTimeout < TimeSpan.FromMinutes(10) Then
+                        If SPIBaseSource.cSPI.DebugMode AndAlso oOpenCloseSendTimeout < TimeSpan.FromMinutes(10) Then
                             .SendTimeout = New TimeSpan(0, 10, 0)
                             .OpenTimeout = New TimeSpan(0, 10, 0)
                             .CloseTimeout = New TimeSpan(0, 10, 0)
@@ -425,8 +425,8 @@ Partial Public Class MELRADEXComConfig
                         .MaxBufferSize = MaxMessageSize
                         ' Same program-based limit as TCP, but the fallback for other programs
                         ' is 500 connections here instead of 100.
-                        If MELRADEXCommonSource.cMELRADEX.MELRADEXProgramId = MELRADEXProgramIds.MFTWCFUnitTestsDB _
-                        OrElse MELRADEXCommonSource.cMELRADEX.MELRADEXProgramId = MELRADEXProgramIds.MFTWCFServiceDB Then
+                        If SPIBaseSource.cSPI.SPIProgramId = SPIProgramIds.MFTWCFUnitTestsDB _
+                        OrElse SPIBaseSource.cSPI.SPIProgramId = SPIProgramIds.MFTWCFServiceDB Then
                             .MaxConnections = 20000
                         Else
                             .MaxConnections = 500
@@ -442,7 +442,7 @@ Partial Public Class MELRADEXComConfig
                         End With
                         .ReceiveTimeout = TimeSpan.FromMinutes(15)
                         .SendTimeout = oOpenCloseSendTimeout
-                        If MELRADEXCommonSource.cMELRADEX.DebugMode Then
+                        If SPIBaseSource.cSPI.DebugMode Then
                             .SendTimeout = New TimeSpan(0, 5, 0)
                             .OpenTimeout = New TimeSpan(0, 5, 0)
                             .CloseTimeout = New TimeSpan(0, 5, 0)
@@ -472,7 +472,7 @@ Partial Public Class MELRADEXComConfig
                             .Security.Message.AlgorithmSuite = oSecurityAlgorithmSuite
                         End If
                         .Security.Message.ClientCredentialType = MessageCredentialType.Windows
-                        If MELRADEXCommonSource.cMELRADEX.DebugMode Then
+                        If SPIBaseSource.cSPI.DebugMode Then
                             .SendTimeout = New TimeSpan(0, 5, 0)
                             .OpenTimeout = New TimeSpan(0, 5, 0)
                         End If
@@ -506,7 +506,7 @@ Partial Public Class MELRADEXComConfig
                             .Security.Message.AlgorithmSuite = oSecurityAlgorithmSuite
                         End If
                         .Security.Message.ClientCredentialType = MessageCredentialType.Windows
-                        If MELRADEXCommonSource.cMELRADEX.DebugMode Then
+                        If SPIBaseSource.cSPI.DebugMode Then
                             .SendTimeout = New TimeSpan(0, 5, 0)
                             .OpenTimeout = New TimeSpan(0, 5, 0)
                         End If
@@ -532,7 +532,7 @@ Partial Public Class MELRADEXComConfig
                         .ReceiveTimeout = TimeSpan.FromMinutes(15)
                         .ReliableSession.Enabled = True
                         .ReliableSession.Ordered = OrderedDelivery
-                        If MELRADEXCommonSource.cMELRADEX.DebugMode Then
+                        If SPIBaseSource.cSPI.DebugMode Then
                             .SendTimeout = New TimeSpan(0, 5, 0)
                             .OpenTimeout = New TimeSpan(0, 5, 0)
                         End If
@@ -556,7 +556,7 @@ Partial Public Class MELRADEXComConfig
                         End With
                         .ReliableSession.Enabled = True
                         .ReliableSession.Ordered = OrderedDelivery
-                        If MELRADEXCommonSource.cMELRADEX.DebugMode Then
+                        If SPIBaseSource.cSPI.DebugMode Then
                             .SendTimeout = New TimeSpan(0, 5, 0)
                             .OpenTimeout = New TimeSpan(0, 5, 0)
                         End If
@@ -580,7 +580,7 @@ Partial Public Class MELRADEXComConfig
                         End With
                         .ReliableSession.Enabled = True
                         .ReliableSession.Ordered = OrderedDelivery
-                        If MELRADEXCommonSource.cMELRADEX.DebugMode Then
+                        If SPIBaseSource.cSPI.DebugMode Then
                             .SendTimeout = New TimeSpan(0, 5, 0)
                             .OpenTimeout = New TimeSpan(0, 5, 0)
                         End If
@@ -627,8 +627,8 @@ Partial Public Class MELRADEXComConfig
                             ' Replace the original text encoding element
                             ' with the new one.
                             oCustomBinding.Elements(iCtr) = oBinaryEncodingBindingElement
-                            If MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.LogIsActive Then
-                                MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.InsertMsg("Binding altered to " & "Binary", True, True)
+                            If SPIBaseSource.cSPI.cSPILog.LogIsActive Then
+                                SPIBaseSource.cSPI.cSPILog.InsertMsg("Binding altered to " & "Binary", True, True)
                             End If
                         End If
                     Next iCtr
@@ -636,15 +636,15 @@ Partial Public Class MELRADEXComConfig
 
                 Case Else
                     ' Unlisted binding types return Nothing. The final settings log is
-                    ' skipped, but Finally still calls MELRADEXExit.
+                    ' skipped, but Finally still calls SPIExit.
                     Return Nothing
 
             End Select
 
             ' Logs the values after defaulting and clamping, so the caller's raw arguments do
             ' not appear. OrderedDelivery shows False for TCP and UDP.
-            If MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.LogIsActive Then
-                MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("CreateBinding BindingType={0}, EncryptionType={1}, MaxMessageSize={2:n0}, OrderedDelivery={3}" _
+            If SPIBaseSource.cSPI.cSPILog.LogIsActive Then
+                SPIBaseSource.cSPI.cSPILog.InsertMsg(String.Format("CreateBinding BindingType={0}, EncryptionType={1}, MaxMessageSize={2:n0}, OrderedDelivery={3}" _
                                                      + Environment.NewLine + "OpenTimeout={4}, SendTimeout={5}, CloseTimeout={6}", _
                                                      BindingType.ToString, EncryptionOption.ToString, MaxMessageSize, OrderedDelivery, _
                                                      oBinding.OpenTimeout, oBinding.SendTimeout, oBinding.CloseTimeout), True, True)
@@ -652,12 +652,12 @@ Partial Public Class MELRADEXComConfig
 
         Catch ex As Exception
             ' Records the failure, then rethrows with the original stack trace intact.
-            MELRADEXCommonSource.cMELRADEX.MELRADEX_ErrAttach(0, "", False, -1, False, EventSeverity.None, EventCategory.None, ex, "")
+            SPIBaseSource.cSPI.SPI_ErrAttach(0, "", False, -1, False, EventSeverity.None, EventCategory.None, ex, "")
             Throw
         Finally
-            ' Runs on every path, including the early Return. If MELRADEXEnter itself threw,
+            ' Runs on every path, including the early Return. If SPIEnter itself threw,
             ' the mark passed here is the default 0.
-            MELRADEXCommonSource.cMELRADEX.MELRADEXExit(iEnterMark)
+            SPIBaseSource.cSPI.SPIExit(iEnterMark)
         End Try
 
         ' Reached only when a binding case completed. Unlisted types have already returned

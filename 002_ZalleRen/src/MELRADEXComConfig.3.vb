@@ -3,30 +3,30 @@ Option Strict On
 Option Infer Off
 
 Imports System.ServiceModel
-Imports MELRADEXStdBaseLib
-Imports MELRADEXStdBaseWLib
-Imports MELRADEXStdEnumLib
+Imports SPIStdBaseLib
+Imports SPIStdBaseWLib
+Imports SPIStdEnumLib
 Imports SPIDBLib
-Imports MELRADEXLicenseLib
+Imports SPILicenseLib
 Imports System.Linq
 Imports System.Data.SqlClient
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Security.Authentication
 Imports System.Security.Cryptography
 
-Partial Public Class MELRADEXComConfig
+Partial Public Class SPIComConfig
     Implements IDisposable
 
 
 
     Public Sub DeleteServiceConfig(ServiceConfigId As Guid)
-        If Not IsMELRADEXCommonInitialized Then Throw New ApplicationException("InitServiceConfig was not called.")
+        If Not IsSPICommonInitialized Then Throw New ApplicationException("InitServiceConfig was not called.")
         Dim rtn As Integer
         Try
-            rtn = cMELRADEX.MELRADEXEnter("MELRADEXComConfig.DeleteServiceConfig ServiceConfigId=" & ServiceConfigId.ToString, MELRADEXBase.EnterExitTraceLevels.Minimum)
+            rtn = cSPI.SPIEnter("SPIComConfig.DeleteServiceConfig ServiceConfigId=" & ServiceConfigId.ToString, SPIBase.EnterExitTraceLevels.Minimum)
             ' The write lock covers the cache, both tables and the file save, so readers never see
             ' the cache and the tables out of step.
-            Using MELRADEXReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
+            Using SPIReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
                 If s_DBConfig Is Nothing Then Throw New ApplicationException("The configuration database has not been loaded.")
                 Dim ComputerName As String = (From s In s_DBConfig.ServiceConfigs).Where(Function(s) CBool(s.ServiceConfigId = ServiceConfigId)).Select(Function(s) s.ComputerName).FirstOrDefault
                 ' An unknown id returns quietly, with no change and no save.
@@ -40,17 +40,17 @@ Partial Public Class MELRADEXComConfig
                 ' agent row remains when it goes.
                 Dim ScRows As DBAgentConfig.AgentConfigsRow() = CType(s_DBConfig.AgentConfigs.Select(String.Format("ServiceConfigId='{0}'", ServiceConfigId)), DBAgentConfig.AgentConfigsRow())
                 For Each mt As DBAgentConfig.AgentConfigsRow In ScRows
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Deleting AgentConfigsRow:" & Environment.NewLine & MELRADEXAdoNet.DisplayRow(s_DBConfig.AgentConfigs, mt), True, True)
+                    If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("Deleting AgentConfigsRow:" & Environment.NewLine & SPIAdoNet.DisplayRow(s_DBConfig.AgentConfigs, mt), True, True)
                     mt.Delete()
                 Next
                 ' AcceptChanges removes deleted rows from the table rather than keeping them as
                 ' pending deletions.
                 s_DBConfig.AcceptChanges()
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Deleting ServiceConfigRow:" & Environment.NewLine & MELRADEXAdoNet.DisplayRow(s_DBConfig.ServiceConfigs, ServiceConfigRow), True, True)
+                If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("Deleting ServiceConfigRow:" & Environment.NewLine & SPIAdoNet.DisplayRow(s_DBConfig.ServiceConfigs, ServiceConfigRow), True, True)
                 ServiceConfigRow.Delete()
                 s_DBConfig.AcceptChanges()
                 WriteXMLDatabase()
             End Using
-        Catch ex As Exception : cMELRADEX.MELRADEX_ErrAttach(0, "", False, -1, False, CType(0, MELRADEXBase.EventSeverity), CType(0, MELRADEXBase.EventCategory), ex, "") : Throw : Finally : cMELRADEX.MELRADEXExit(rtn) : End Try
+        Catch ex As Exception : cSPI.SPI_ErrAttach(0, "", False, -1, False, CType(0, SPIBase.EventSeverity), CType(0, SPIBase.EventCategory), ex, "") : Throw : Finally : cSPI.SPIExit(rtn) : End Try
     End Sub
 End Class

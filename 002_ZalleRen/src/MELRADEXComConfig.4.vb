@@ -1,8 +1,8 @@
 Imports SPIDBLib
 Imports System.IO
-Imports MELRADEXStdBaseLib.MELRADEXBase
+Imports SPIStdBaseLib.SPIBase
 
-Partial Public Class MELRADEXComConfig
+Partial Public Class SPIComConfig
     Implements IDisposable
 
 #Region "Merge In Remote Configuration (32bits -> 64 bits handling)"
@@ -14,12 +14,12 @@ Partial Public Class MELRADEXComConfig
     Private Sub MergeInRemoteConfiguration()
         Dim regKeyName As String
         Dim fileName As String
-        If Not MELRADEXCommonSource.IsMELRADEXCommonInitialized Then Throw New ApplicationException("InitServiceConfig was not called.")
+        If Not SPIBaseSource.IsSPICommonInitialized Then Throw New ApplicationException("InitServiceConfig was not called.")
 
         ' Only the sync and endpoint configuration programs have a remote file; any other program
         ' id returns before the trace is entered.
-        Select Case MELRADEXCommonSource.cMELRADEX.MELRADEXProgramId
-            Case MELRADEXProgramIds._SPIE_MELRADEX_PROGID_SYNC
+        Select Case SPIBaseSource.cSPI.SPIProgramId
+            Case SPIProgramIds._SPIE_SPI_PROGID_SYNC
                 If ProductId = ProductIds.ProductRocessorEx Then
                     regKeyName = "SyncLockStatus8"
                 ElseIf ProductId = ProductIds.ProductD Then
@@ -31,8 +31,8 @@ Partial Public Class MELRADEXComConfig
                 End If
 
                 fileName = "SyncLockStatus.xml"
-            Case MELRADEXProgramIds._SPIE_MELRADEX_PROGID_PCCONFIG,
-                 MELRADEXProgramIds._SPIE_MELRADEX_PROGID_LICENSETESTCONTROL 'MELRADEXPro development
+            Case SPIProgramIds._SPIE_SPI_PROGID_PCCONFIG,
+                 SPIProgramIds._SPIE_SPI_PROGID_LICENSETESTCONTROL 'SPIPro development
                 If ProductId = ProductIds.ProductRocessorEx8 Then
                     regKeyName = "SyncEndpoint8"
                 ElseIf ProductId = ProductIds.ProductD9 Then
@@ -54,7 +54,7 @@ Partial Public Class MELRADEXComConfig
         Dim mStk As Integer
         Try
 
-            mStk = MELRADEXCommonSource.cMELRADEX.MELRADEXEnter("MELRADEXComConfig.MergeInRemoteConfiguration", EnterExitTraceLevels.Normal)
+            mStk = SPIBaseSource.cSPI.SPIEnter("SPIComConfig.MergeInRemoteConfiguration", EnterExitTraceLevels.Normal)
             Dim fullPath As String = ""
 
             ' A 32-bit install writes its keys under Wow6432Node, so that location is tried when
@@ -64,7 +64,7 @@ Partial Public Class MELRADEXComConfig
                 lRegistry = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("\Software\Wow6432Node\BravaDor\" & regKeyName, False)
             End If
             If lRegistry Is Nothing Then
-                If MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.LogIsActive Then MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.InsertMsg("No remote configuration registry key found for: " & regKeyName, True, True)
+                If SPIBaseSource.cSPI.cSPILog.LogIsActive Then SPIBaseSource.cSPI.cSPILog.InsertMsg("No remote configuration registry key found for: " & regKeyName, True, True)
                 Return
             End If
             fullPath = CStr(lRegistry.GetValue("ConnectionConfigPath"))
@@ -72,19 +72,19 @@ Partial Public Class MELRADEXComConfig
             ' Len also returns 0 for Nothing, so a missing value and an empty value are both
             ' skipped here.
             If Len(fullPath) = 0 Then
-                If MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.LogIsActive Then MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.InsertMsg("No remote configuration path found for: " & regKeyName, True, True)
+                If SPIBaseSource.cSPI.cSPILog.LogIsActive Then SPIBaseSource.cSPI.cSPILog.InsertMsg("No remote configuration path found for: " & regKeyName, True, True)
                 Return
             End If
 
             ' A configured folder of C:\Cfg becomes C:\Cfg\SyncEndpoint.xml.
-            fullPath = MELRADEXCommonSource.cMELRADEX.MELRADEX_BackslashAtEnd(fullPath, "\") & fileName
+            fullPath = SPIBaseSource.cSPI.SPI_BackslashAtEnd(fullPath, "\") & fileName
 
             If Not File.Exists(fullPath) Then
-                If MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.LogIsActive Then MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.InsertMsg("No remote configuration file found at: " & fullPath, True, True)
+                If SPIBaseSource.cSPI.cSPILog.LogIsActive Then SPIBaseSource.cSPI.cSPILog.InsertMsg("No remote configuration file found at: " & fullPath, True, True)
                 Return
             End If
 
-            MELRADEXCommonSource.cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Adding network configuration from: {0}", fullPath), True, True)
+            SPIBaseSource.cSPI.cSPILog.InsertMsg(String.Format("Adding network configuration from: {0}", fullPath), True, True)
 
             Dim configDB As New DBAgentConfig
             ' Constraints are off while reading so rows can load in any order. Turning them back
@@ -101,7 +101,7 @@ Partial Public Class MELRADEXComConfig
             WriteXMLDatabase()
 
         Catch ex As Exception
-            MELRADEXCommonSource.cMELRADEX.MELRADEX_ErrAttach(0, "Unable to merge in a remote configuration. ", False, -1, False, EventSeverity.None, EventCategory.None, ex, "")
+            SPIBaseSource.cSPI.SPI_ErrAttach(0, "Unable to merge in a remote configuration. ", False, -1, False, EventSeverity.None, EventCategory.None, ex, "")
         Finally
             ' The early returns inside Try also pass through here, so the key is always closed and
             ' the trace exited.
@@ -109,7 +109,7 @@ Partial Public Class MELRADEXComConfig
                 lRegistry.Close()
                 lRegistry = Nothing
             End If
-            MELRADEXCommonSource.cMELRADEX.MELRADEXExit(mStk)
+            SPIBaseSource.cSPI.SPIExit(mStk)
         End Try
     End Sub
 #End Region

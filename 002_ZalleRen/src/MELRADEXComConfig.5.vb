@@ -1,20 +1,20 @@
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports SPIDBLib
-Imports MELRADEXStdBaseLib
-Imports MELRADEXStdBaseLib.MELRADEXBase
-Imports MELRADEXStdEnumLib
-Imports MELRADEXStdEnumLib.MFTEnums
-Imports MELRADEXStdBaseWLib
+Imports SPIStdBaseLib
+Imports SPIStdBaseLib.SPIBase
+Imports SPIStdEnumLib
+Imports SPIStdEnumLib.MFTEnums
+Imports SPIStdBaseWLib
 
-Partial Public Class MELRADEXComConfig
+Partial Public Class SPIComConfig
     Implements IDisposable
 #Region "Import XML Configuration"
     ''' <summary>Replace the current definitions with those contained in an XML configuration file.</summary>
     ''' <remarks>We will leave any "Local Definitions" (primary database) in place, and will replace any items
     ''' associated with a database that matches the database in <paramref name="ImportDB"/>. If no DB matches,
     ''' then we will add the new database and its items to the configuration. This is intended to allow the
-    ''' MELRADEXDefine configuration utility to export a configuration and import into a remote machine/service.</remarks>
+    ''' SPIDefine configuration utility to export a configuration and import into a remote machine/service.</remarks>
     Public Sub ReplaceDataset(ImportDB As DBAgentConfig)
         Dim nEnter As Integer
         Dim dr As List(Of DBAgentConfig.ServiceConfigsRow)
@@ -24,19 +24,19 @@ Partial Public Class MELRADEXComConfig
         Dim oldsdb As List(Of DBAgentConfig.SourceDatabasesRow)
 
         Try
-            nEnter = cMELRADEX.MELRADEXEnter(NameOf(MELRADEXComConfig) & ".ReplaceDataset", EnterExitTraceLevels.Normal)
+            nEnter = cSPI.SPIEnter(NameOf(SPIComConfig) & ".ReplaceDataset", EnterExitTraceLevels.Normal)
 
-            Using MELRADEXReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
+            Using SPIReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
                 Dim ServiceConfigIds As List(Of Guid)
                 Dim AgentConfigIds As List(Of Guid)
                 Dim ConnectionIds As List(Of Guid)
 
                 ' Take great care validating and coercing values in ImportDB
                 ValidateConfigDB(ImportDB)
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                    If (cMELRADEX.DebugMode OrElse m_TraceConfigChanges OrElse (cMELRADEX.cMELRADEXLog.DetailLevel And eMultipleMsgLogDetailLevels.Detailed) <> 0) Then _
-                        cMELRADEX.cMELRADEXLog.InsertMsg("ImportDB: " & System.Environment.NewLine &
-                            MELRADEXAdoNet.DisplayDatasetRows(ImportDB, True), True, True)
+                If cSPI.cSPILog.LogIsActive Then
+                    If (cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And eMultipleMsgLogDetailLevels.Detailed) <> 0) Then _
+                        cSPI.cSPILog.InsertMsg("ImportDB: " & System.Environment.NewLine &
+                            SPIAdoNet.DisplayDatasetRows(ImportDB, True), True, True)
                 End If
 
                 ' The import can run before any local store has been loaded, so an empty dataset
@@ -50,7 +50,7 @@ Partial Public Class MELRADEXComConfig
                     Select(Function(s) s.DBGUID).FirstOrDefault
 
                 ' Remove any old source database rows
-                If (cMELRADEX.MELRADEXProgramId <> MELRADEXProgramIds.cMELRADEXAnalyst AndAlso cMELRADEX.MELRADEXProgramId <> MELRADEXProgramIds.cSPIMD5) Then
+                If (cSPI.SPIProgramId <> SPIProgramIds.cSPIAnalyst AndAlso cSPI.SPIProgramId <> SPIProgramIds.cSPIMD5) Then
 
                     ' Remove ALL obsolete source databases rows, leaving only any that are being updated.
                     ' First get a list of all rows we need to remove.
@@ -61,7 +61,7 @@ Partial Public Class MELRADEXComConfig
                     Next
                     ' AcceptChanges takes the deleted rows out of the table, so the later queries
                     ' and the merge do not see them. This block runs for every program except
-                    ' cMELRADEXAnalyst and cSPIMD5. When ImportDB has only Guid.Empty rows,
+                    ' cSPIAnalyst and cSPIMD5. When ImportDB has only Guid.Empty rows,
                     ' s_DBGuid is Guid.Empty and only the primary row survives.
                     s_DBConfig.AcceptChanges()
                 End If
@@ -74,8 +74,8 @@ Partial Public Class MELRADEXComConfig
 
                 ' We will remove the unused ones now
                 For Each drDel As DBAgentConfig.ServiceConfigsRow In dr
-                    If (cMELRADEX.cMELRADEXLog.LogIsActive) Then _
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Removing obsolete ServiceConfigId={0}", drDel.ServiceConfigId), True, True)
+                    If (cSPI.cSPILog.LogIsActive) Then _
+                        cSPI.cSPILog.InsertMsg(String.Format("Removing obsolete ServiceConfigId={0}", drDel.ServiceConfigId), True, True)
                     drDel.Delete()
                 Next
                 ' Each table is deleted and accepted on its own, so a failure part way leaves the
@@ -87,8 +87,8 @@ Partial Public Class MELRADEXComConfig
 
                 ar = (From c In s_DBConfig.AgentConfigs Where Not AgentConfigIds.Contains(c.AgentConfigId) Select c).ToList()
                 For Each drDel As DBAgentConfig.AgentConfigsRow In ar
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Removing obsolete AgentConfigId={0}, BindingType={1}, PortNumber={2}",
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg(String.Format("Removing obsolete AgentConfigId={0}, BindingType={1}, PortNumber={2}",
                             drDel.AgentConfigId, CType(drDel.BindingType, BindingTypes), drDel.PortNumber), True, True)
                     End If
                     drDel.Delete()
@@ -103,8 +103,8 @@ Partial Public Class MELRADEXComConfig
                 ' merge below.
                 aRows = (From a In s_DBConfig.AgentConnections Where Not ConnectionIds.Contains(a.ConnectionId) Select a).ToList()
                 For Each drDel As DBAgentConfig.AgentConnectionsRow In aRows
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Removing obsolete ConnectionId={0}",
+                    If cSPI.cSPILog.LogIsActive Then
+                        cSPI.cSPILog.InsertMsg(String.Format("Removing obsolete ConnectionId={0}",
                             drDel.ConnectionId), True, True)
                     End If
                     drDel.Delete()
@@ -117,10 +117,10 @@ Partial Public Class MELRADEXComConfig
                 ' key.
                 s_DBConfig.Merge(ImportDB, False)
                 s_DBConfig.AcceptChanges()
-                If (cMELRADEX.cMELRADEXLog.LogIsActive) Then
-                    If (cMELRADEX.DebugMode OrElse m_TraceConfigChanges OrElse (cMELRADEX.cMELRADEXLog.DetailLevel And eMultipleMsgLogDetailLevels.Detailed) <> 0) Then _
-                        cMELRADEX.cMELRADEXLog.InsertMsg("Merged configuration data: " &
-                            System.Environment.NewLine & MELRADEXAdoNet.DisplayDatasetRows(s_DBConfig, True), True, True)
+                If (cSPI.cSPILog.LogIsActive) Then
+                    If (cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And eMultipleMsgLogDetailLevels.Detailed) <> 0) Then _
+                        cSPI.cSPILog.InsertMsg("Merged configuration data: " &
+                            System.Environment.NewLine & SPIAdoNet.DisplayDatasetRows(s_DBConfig, True), True, True)
                 End If
 
                 ' Next, remove any obsolete service config references
@@ -145,11 +145,11 @@ Partial Public Class MELRADEXComConfig
             End Using
         Catch ex As Exception
             ' Rethrows with the original stack once the error is attached. The Finally block pairs
-            ' MELRADEXExit with the MELRADEXEnter above on every path.
-            MELRADEX_AssertErrAttach(ex, "", "")
+            ' SPIExit with the SPIEnter above on every path.
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEXExit(nEnter)
+            cSPI.SPIExit(nEnter)
         End Try
 
     End Sub
@@ -181,12 +181,12 @@ Partial Public Class MELRADEXComConfig
 #End Region
 #Region "XML Data Store Maint"
     ''' <summary>Delete the XML Database, and reset members variables so iit can be recreated if nec</summary>
-    Public Sub DeleteXMLDatabase(clsMELRADEX As MELRADEXBase)
+    Public Sub DeleteXMLDatabase(clsSPI As SPIBase)
         Dim nEnter As Integer
 
         Try
-            nEnter = cMELRADEX.MELRADEXEnter(NameOf(MELRADEXComConfig) & ".DeleteXMLDatabase", EnterExitTraceLevels.Normal)
-            Using LockConfig = MELRADEXReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
+            nEnter = cSPI.SPIEnter(NameOf(SPIComConfig) & ".DeleteXMLDatabase", EnterExitTraceLevels.Normal)
+            Using LockConfig = SPIReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
                 If File.Exists(ConfigPath) Then
                     File.Delete(ConfigPath)
                 End If
@@ -198,10 +198,10 @@ Partial Public Class MELRADEXComConfig
 
         Catch ex As Exception
             ' No assertion here, to prevent a popup at startup of the primary svc.
-            cMELRADEX.MELRADEX_ErrAttach(0, "", False, -1, False, EventSeverity.None, EventCategory.None, ex, "")
+            cSPI.SPI_ErrAttach(0, "", False, -1, False, EventSeverity.None, EventCategory.None, ex, "")
             Throw
         Finally
-            cMELRADEX.MELRADEXExit(nEnter)
+            cSPI.SPIExit(nEnter)
         End Try
 
     End Sub
@@ -211,14 +211,14 @@ Partial Public Class MELRADEXComConfig
         Dim nEnter As Integer
 
         Try
-            nEnter = cMELRADEX.MELRADEXEnter(NameOf(MELRADEXComConfig) & ".LoadLocalXMLDB", EnterExitTraceLevels.Normal)
-            Using LockConfig = MELRADEXReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
-                If cMELRADEX.ProductCategory = ProductCategories.cMELRADEXAddIn Then
-                    Throw New ApplicationException(MELRADEX_Msg(eMELRADEX_Msg.MsgMELRADEX_AddinCantHaveConfigDB))
+            nEnter = cSPI.SPIEnter(NameOf(SPIComConfig) & ".LoadLocalXMLDB", EnterExitTraceLevels.Normal)
+            Using LockConfig = SPIReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
+                If cSPI.ProductCategory = ProductCategories.cSPIAddIn Then
+                    Throw New ApplicationException(SPI_Msg(eSPI_Msg.MsgSPI_AddinCantHaveConfigDB))
                 End If
 
                 ' Read the configuration from a previously persisted XML file.
-                cMELRADEX.cMELRADEXLog.InsertMsg($"Reading configuration from {ConfigPath}", True, True)
+                cSPI.cSPILog.InsertMsg($"Reading configuration from {ConfigPath}", True, True)
                 s_DBConfig = New DBAgentConfig
 
                 If (File.Exists(ConfigPath)) Then
@@ -231,8 +231,8 @@ Partial Public Class MELRADEXComConfig
                         s_DBConfig.ReadXml(ConfigPath, System.Data.XmlReadMode.Auto)
                         s_DBConfig.EnforceConstraints = True
                     Catch ex As Exception
-                        MELRADEX_AssertNotify(ex, MELRADEX_Msg(eMELRADEX_Msg.MsgSPIDB_BadXMLConfig) & MELRADEX_Msg(eMELRADEX_Msg.MsgSPIDB_RecreateXMLConfig) &
-                                         MELRADEX_Msg(eMELRADEX_Msg.MsgSPIDB_ConfigLostWarning), "")
+                        SPI_AssertNotify(ex, SPI_Msg(eSPI_Msg.MsgSPIDB_BadXMLConfig) & SPI_Msg(eSPI_Msg.MsgSPIDB_RecreateXMLConfig) &
+                                         SPI_Msg(eSPI_Msg.MsgSPIDB_ConfigLostWarning), "")
 
                         ' Don't worry about any exceptions.  Just clear the configuration.
                         s_DBConfig.Clear()
@@ -255,15 +255,15 @@ Partial Public Class MELRADEXComConfig
                         s_DBConfig.AcceptChanges()
 
                         ' Trace the configuation
-                        If (cMELRADEX.cMELRADEXLog.LogIsActive) Then _
-                            cMELRADEX.cMELRADEXLog.InsertMsg("XML dataset as loaded: " &
-                                System.Environment.NewLine & MELRADEXAdoNet.DisplayDatasetRows(s_DBConfig, True), True, True)
+                        If (cSPI.cSPILog.LogIsActive) Then _
+                            cSPI.cSPILog.InsertMsg("XML dataset as loaded: " &
+                                System.Environment.NewLine & SPIAdoNet.DisplayDatasetRows(s_DBConfig, True), True, True)
 
                         ' Make sure the database is valid
                         ValidateConfigDB(s_DBConfig)
                     End If
                 Else
-                    cMELRADEX.cMELRADEXLog.InsertMsg("No database found. Creating new database. ", True, True)
+                    cSPI.cSPILog.InsertMsg("No database found. Creating new database. ", True, True)
                     s_DBConfig.Clear()
                 End If
 
@@ -283,7 +283,7 @@ Partial Public Class MELRADEXComConfig
                 If PrimaryDatabaseRow Is Nothing Then
                     PrimaryDatabaseRow = s_DBConfig.SourceDatabases.NewSourceDatabasesRow()
                     PrimaryDatabaseRow.AlterDate = DateTime.UtcNow
-                    PrimaryDatabaseRow.DBDateZero = MELRADEXBase.DBDateZero
+                    PrimaryDatabaseRow.DBDateZero = SPIBase.DBDateZero
                     PrimaryDatabaseRow.DBGUID = Guid.Empty
                     PrimaryDatabaseRow.Description = "Local Definitions"
                     PrimaryDatabaseRow.Flags = 0
@@ -326,8 +326,8 @@ Partial Public Class MELRADEXComConfig
 
                     ' 12/28/2015, Bug #1089873: An AddIn operating in SQL TraceAll mode needs to retrieve
                     ' additional columns for the invariant row.
-                    If cMELRADEX.MELRADEXProgramId = MELRADEXProgramIds.cMELRADEXAnalystXL OrElse cMELRADEX.MELRADEXProgramId = MELRADEXProgramIds.cMELRADEXAnalystWin OrElse
-                       cMELRADEX.MELRADEXProgramId = MELRADEXProgramIds.cSPIMD5 Then .Flags = .Flags Or ServiceFlagValues.SQLTraceAllInvariants
+                    If cSPI.SPIProgramId = SPIProgramIds.cSPIAnalystXL OrElse cSPI.SPIProgramId = SPIProgramIds.cSPIAnalystWin OrElse
+                       cSPI.SPIProgramId = SPIProgramIds.cSPIMD5 Then .Flags = .Flags Or ServiceFlagValues.SQLTraceAllInvariants
 
                     .MaxDiskBusy = 0
                     .MaxFileCopies = 0
@@ -378,11 +378,11 @@ Partial Public Class MELRADEXComConfig
 
                     LocalACRow = s_DBConfig.AgentConfigs.NewAgentConfigsRow()
                     ' IMPORTANT NOTE:
-                    ' This entry supports the best MFT cMELRADEXAnalyst->cMELRADEXCollector connection method. This supports local and remote connections
+                    ' This entry supports the best MFT cSPIAnalyst->cSPICollector connection method. This supports local and remote connections
                     ' using the actual machine name, instead of localhost. This eliminates the reason to have both Friendly AND Actual computer
                     ' names.  This second connection entry was inserted strictly as a convenience for the customer so down-level versions of
-                    ' cMELRADEXAnalyst will connect to their (newly-upgraded) up-level cMELRADEXGate (normal GUI) version.  The down-level version
-                    ' will always use the local computer name to connect to cMELRADEXCollector [even if cMELRADEXCollector is running remotely].
+                    ' cSPIAnalyst will connect to their (newly-upgraded) up-level cSPIGate (normal GUI) version.  The down-level version
+                    ' will always use the local computer name to connect to cSPICollector [even if cSPICollector is running remotely].
                     '
                     With LocalACRow
                         ' Second default connection: same computer name, inbound only and with no
@@ -410,10 +410,10 @@ Partial Public Class MELRADEXComConfig
             End Using
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEXExit(nEnter)
+            cSPI.SPIExit(nEnter)
         End Try
     End Sub
 
@@ -422,7 +422,7 @@ Partial Public Class MELRADEXComConfig
     ''' <summary>Report whether any connections have been defined</summary>
     Public ReadOnly Property HasConnectionsDefined As Boolean
         Get
-            Using MELRADEXLock = MELRADEXReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
+            Using SPILock = SPIReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
                 ' Any row with a non-empty AgentConfigId gives True. With no such rows,
                 ' FirstOrDefault of Boolean gives False.
                 Return (From a In s_DBConfig.AgentConfigs Where a.AgentConfigId <> Guid.Empty Select True).FirstOrDefault()

@@ -1,19 +1,19 @@
-Imports MELRADEXStdBaseLib
-Imports MELRADEXStdBaseLib.MELRADEXBase
-Imports MELRADEXStdBaseLib.MELRADEXEventLog
-Imports MELRADEXStdBaseLib.MELRADEXFileStream
-Imports MELRADEXStdBaseLib.MELRADEXString
-Imports MELRADEXStdBaseWLib
-Imports MELRADEXStdBaseWLib.MELRADEXRegistry
-Imports MELRADEXStdEnumLib
-Imports MELRADEXLicenseLib.LicensingOptIns
-Imports MELRADEXStdBaseLib.MELRADEXException
-Imports SPIDBLib.MELRADEXAdoNet
+Imports SPIStdBaseLib
+Imports SPIStdBaseLib.SPIBase
+Imports SPIStdBaseLib.SPIEventLog
+Imports SPIStdBaseLib.SPIFileStream
+Imports SPIStdBaseLib.SPIString
+Imports SPIStdBaseWLib
+Imports SPIStdBaseWLib.SPIRegistry
+Imports SPIStdEnumLib
+Imports SPILicenseLib.LicensingOptIns
+Imports SPIStdBaseLib.SPIException
+Imports SPIDBLib.SPIAdoNet
 
-Partial Public Class MELRADEXComConfig
+Partial Public Class SPIComConfig
     Implements IDisposable
 
-#Region " MELRADEXComConfigDB Data "
+#Region " SPIComConfigDB Data "
 
 #End Region
 
@@ -40,7 +40,7 @@ Partial Public Class MELRADEXComConfig
     ''' <returns>True if it succeeds.</returns>
     ''' <remarks>MT Safe.</remarks>
     ''' -------------------------------------------------------------------------------------------
-    Public Function UpdateConfiguration(ByVal DBUpdates As DBAgentConfig, ByVal IsImported As Boolean _
+    Public Overloads Function UpdateConfiguration(ByVal DBUpdates As DBAgentConfig, ByVal IsImported As Boolean _
         , ByRef NewItems As List(Of String)) As Boolean
 
         Dim Success As Boolean = False
@@ -48,19 +48,19 @@ Partial Public Class MELRADEXComConfig
         ' exception it holds whatever was added before the failure.
         NewItems = New List(Of String)
 
-        Dim MELRADEXEnterCookie As Integer
+        Dim SPIEnterCookie As Integer
         Try
-            MELRADEXEnterCookie = cMELRADEX.MELRADEXEnter("MELRADEXComConfig.UpdateConfiguration", EnterExitTraceLevels.Normal)
+            SPIEnterCookie = cSPI.SPIEnter("SPIComConfig.UpdateConfiguration", EnterExitTraceLevels.Normal)
 
             ' The write lock covers the whole merge, the logging and AcceptChanges, so code taking
             ' s_LockDBAndConfig never sees a half-merged config.
-            Using MELRADEXReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
+            Using SPIReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
 
-                If (cMELRADEX.cMELRADEXLog.LogIsActive) Then
+                If (cSPI.cSPILog.LogIsActive) Then
                     ' Format: Events based so that it only takes one log line to
                     ' Copy objects from active DB to config to generate the diff file.
-                    If (cMELRADEX.DebugMode OrElse m_TraceConfigChanges OrElse (cMELRADEX.cMELRADEXLog.DetailLevel And 128) <> 0) Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg($"IsImported={IsImported}, DBUpdates: " & Environment.NewLine _
+                    If (cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And 128) <> 0) Then
+                        cSPI.cSPILog.InsertMsg($"IsImported={IsImported}, DBUpdates: " & Environment.NewLine _
                         & DisplayDatasetRows(DBUpdates, True), True, True)
                     End If
                 End If
@@ -149,8 +149,8 @@ Partial Public Class MELRADEXComConfig
                             .VersionMajor = ServiceConfig.VersionMajor
                             .VersionMinor = ServiceConfig.VersionMinor
                             s_DBConfig.ServiceConfigs.AddServiceConfigsRow(LocalServiceConfigInConfig)
-                            If (cMELRADEX.cMELRADEXLog.LogIsActive) Then
-                                cMELRADEX.cMELRADEXLog.InsertMsg("Added ServiceConfig:" & Environment.NewLine _
+                            If (cSPI.cSPILog.LogIsActive) Then
+                                cSPI.cSPILog.InsertMsg("Added ServiceConfig:" & Environment.NewLine _
                                             & DisplayRow(s_DBConfig.ServiceConfigs, LocalServiceConfigInConfig), _
                                 True, True)
                             End If
@@ -173,8 +173,8 @@ Partial Public Class MELRADEXComConfig
                                 ' An existing entry that becomes imported is reported in NewItems
                                 ' as well.
                                 NewItems.Add(LocalServiceConfigUpdateName)
-                                If (cMELRADEX.cMELRADEXLog.LogIsActive) Then
-                                    cMELRADEX.cMELRADEXLog.InsertMsg("Updated ServiceConfig:" & Environment.NewLine _
+                                If (cSPI.cSPILog.LogIsActive) Then
+                                    cSPI.cSPILog.InsertMsg("Updated ServiceConfig:" & Environment.NewLine _
                                                 & DisplayRow(s_DBConfig.ServiceConfigs, LocalServiceConfigInConfig) _
                                     , True, True)
                                 End If
@@ -199,8 +199,8 @@ Partial Public Class MELRADEXComConfig
                     NewLocalServiceConfigId = SvcCfgIdMap(LocalServerIdInUpdate)
                 End If
 
-                If (cMELRADEX.cMELRADEXLog.LogIsActive) Then
-                    cMELRADEX.cMELRADEXLog.InsertMsg($"LocalServerIdInUpdate={LocalServerIdInUpdate}, NewLocalServiceConfigId={NewLocalServiceConfigId}", True, True)
+                If (cSPI.cSPILog.LogIsActive) Then
+                    cSPI.cSPILog.InsertMsg($"LocalServerIdInUpdate={LocalServerIdInUpdate}, NewLocalServiceConfigId={NewLocalServiceConfigId}", True, True)
                 End If
 
                 ' Update the AgentConfig table
@@ -272,8 +272,8 @@ Partial Public Class MELRADEXComConfig
                                     .TimeoutSeconds = AgentConfig.TimeoutSeconds
                                     s_DBConfig.AgentConfigs.AddAgentConfigsRow(AgentConfigInConfig)
 
-                                    If (cMELRADEX.cMELRADEXLog.LogIsActive) Then
-                                        cMELRADEX.cMELRADEXLog.InsertMsg("Added AgentConfig:" & Environment.NewLine _
+                                    If (cSPI.cSPILog.LogIsActive) Then
+                                        cSPI.cSPILog.InsertMsg("Added AgentConfig:" & Environment.NewLine _
                                                     & DisplayRow(s_DBConfig.AgentConfigs, AgentConfigInConfig), _
                                                                 True, True)
                                     End If
@@ -300,8 +300,8 @@ Partial Public Class MELRADEXComConfig
                                         .LimitPercentOfNet = AgentConfig.LimitPercentOfNet
                                         .TimeoutSeconds = AgentConfig.TimeoutSeconds
 
-                                        If (cMELRADEX.cMELRADEXLog.LogIsActive) Then
-                                            cMELRADEX.cMELRADEXLog.InsertMsg("Updated AgentConfig:" & Environment.NewLine _
+                                        If (cSPI.cSPILog.LogIsActive) Then
+                                            cSPI.cSPILog.InsertMsg("Updated AgentConfig:" & Environment.NewLine _
                                                         & DisplayRow(s_DBConfig.AgentConfigs, AgentConfigInConfig), _
                                                 True, True)
                                         End If
@@ -384,8 +384,8 @@ Partial Public Class MELRADEXComConfig
                                     ConnectionInConfig.SendIPAddress = Connection.SendIPAddress
                                     ConnectionInConfig.SourceServiceConfigId = NewLocalServiceConfigId
                                     ConnectionInConfig.TimeoutSeconds = Connection.TimeoutSeconds
-                                    If (cMELRADEX.cMELRADEXLog.LogIsActive) Then
-                                        cMELRADEX.cMELRADEXLog.InsertMsg("Added AgentConnection:" & Environment.NewLine _
+                                    If (cSPI.cSPILog.LogIsActive) Then
+                                        cSPI.cSPILog.InsertMsg("Added AgentConnection:" & Environment.NewLine _
                                                     & DisplayRow(s_DBConfig.AgentConnections, ConnectionInConfig), _
                                                     True, True)
                                     End If
@@ -405,8 +405,8 @@ Partial Public Class MELRADEXComConfig
                                     ConnectionInConfig.LimitPercentOfNet = Connection.LimitPercentOfNet
                                     ConnectionInConfig.Priority = Connection.Priority
                                     ConnectionInConfig.TimeoutSeconds = Connection.TimeoutSeconds
-                                    If (cMELRADEX.cMELRADEXLog.LogIsActive) Then
-                                        cMELRADEX.cMELRADEXLog.InsertMsg("Updated AgentConnection:" & Environment.NewLine _
+                                    If (cSPI.cSPILog.LogIsActive) Then
+                                        cSPI.cSPILog.InsertMsg("Updated AgentConnection:" & Environment.NewLine _
                                                     & DisplayRow(s_DBConfig.AgentConnections, ConnectionInConfig), _
                                                     True, True)
                                     End If
@@ -424,11 +424,11 @@ Partial Public Class MELRADEXComConfig
                 s_DBConfig.AcceptChanges()
 
                 ' NOTE THIS OUTER IF MUST ALWAYS AGREE WITH DETAIL FROM THE LOG ENTRY ABOVE.
-                If (cMELRADEX.cMELRADEXLog.LogIsActive) Then
+                If (cSPI.cSPILog.LogIsActive) Then
                     ' Format: Events based so that it only takes one log line to
                     ' Copy objects from active DB to config to generate the diff file.
-                    If (cMELRADEX.DebugMode OrElse m_TraceConfigChanges OrElse (cMELRADEX.cMELRADEXLog.DetailLevel And 128) <> 0) Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg("Updated configuration dataset: " & Environment.NewLine _
+                    If (cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And 128) <> 0) Then
+                        cSPI.cSPILog.InsertMsg("Updated configuration dataset: " & Environment.NewLine _
                             & DisplayDatasetRows(s_DBConfig, True),
                             True, True)
                     End If
@@ -436,13 +436,13 @@ Partial Public Class MELRADEXComConfig
             End Using
 
         Catch GeneralException As Exception
-            ' Success is set only after both merge loops, so if MELRADEX_AssertErrAttach returns,
+            ' Success is set only after both merge loops, so if SPI_AssertErrAttach returns,
             ' the call returns False.
-            MELRADEX_AssertErrAttach(GeneralException, "", "")
+            SPI_AssertErrAttach(GeneralException, "", "")
         Finally
-            ' Runs on every exit, including the early return, so each MELRADEXEnter is matched by
-            ' one MELRADEXExit.
-            cMELRADEX.MELRADEXExit(MELRADEXEnterCookie)
+            ' Runs on every exit, including the early return, so each SPIEnter is matched by
+            ' one SPIExit.
+            cSPI.SPIExit(SPIEnterCookie)
         End Try
 
         Return Success

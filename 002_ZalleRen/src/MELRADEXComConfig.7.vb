@@ -2,10 +2,10 @@ Option Strict On
 Option Explicit On
 Option Infer On
 
-Imports MELRADEXStdBaseWLib
-Imports MELRADEXStdBaseLib.MELRADEXBase
+Imports SPIStdBaseWLib
+Imports SPIStdBaseLib.SPIBase
 Imports System.Data.SqlClient
-Partial Public Class MELRADEXComConfig
+Partial Public Class SPIComConfig
     Implements IDisposable
 
 #Region "Public Types and Constants"
@@ -21,10 +21,10 @@ Partial Public Class MELRADEXComConfig
         Dim lTraceId As Integer
 
         Try
-            lTraceId = cMELRADEX.MELRADEXEnter(NameOf(MELRADEXComConfig) & ".MergeConfiguration from " & SourceMachine, EnterExitTraceLevels.Low)
+            lTraceId = cSPI.SPIEnter(NameOf(SPIComConfig) & ".MergeConfiguration from " & SourceMachine, EnterExitTraceLevels.Low)
 
-            If cMELRADEX.ProductCategory = ProductCategories.Hub Then
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Ignoring configuration update because the current machine is a Hub. ", True, True)
+            If cSPI.ProductCategory = ProductCategories.Hub Then
+                If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("Ignoring configuration update because the current machine is a Hub. ", True, True)
             Else
                 ' Only the first row with an empty DBGUID is removed here.
                 Dim lGuidItem = (From d In DBUpdates.SourceDatabases
@@ -32,7 +32,7 @@ Partial Public Class MELRADEXComConfig
                                  Select d).FirstOrDefault
 
                 If lGuidItem IsNot Nothing Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("Removing all DBGUID=Guid.Empty references and children from DBUpdates.", True, True)
+                    If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("Removing all DBGUID=Guid.Empty references and children from DBUpdates.", True, True)
                     lGuidItem.Delete()
                     ' AcceptChanges takes the deleted row out of the table, so validation and
                     ' merge never touch a row in the Deleted state, which would throw on field
@@ -48,26 +48,26 @@ Partial Public Class MELRADEXComConfig
                                               Select s.DBGUID).FirstOrDefault
 
                 If lCurrentDBGuid = Guid.Empty Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("No updates are present. ", True, True)
+                    If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("No updates are present. ", True, True)
                 Else
-                    If cMELRADEX.cMELRADEXLog.LogIsActive AndAlso (cMELRADEX.DebugMode OrElse m_TraceConfigChanges OrElse (cMELRADEX.cMELRADEXLog.DetailLevel And MELRADEXLogV2.LogDetailLevels.ConfigPkgs) <> 0) Then
-                        cMELRADEX.cMELRADEXLog.InsertMsg("DBUpdates: " & Environment.NewLine & SPIDBLib.MELRADEXAdoNet.DisplayDatasetRows(DBUpdates, True), True, True)
+                    If cSPI.cSPILog.LogIsActive AndAlso (cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And SPILogV2.LogDetailLevels.ConfigPkgs) <> 0) Then
+                        cSPI.cSPILog.InsertMsg("DBUpdates: " & Environment.NewLine & SPIDBLib.SPIAdoNet.DisplayDatasetRows(DBUpdates, True), True, True)
                     End If
 
                     ' The write lock covers the user-settings check, merge, cleanup and local DB
                     ' update, so no reader sees a partly merged configuration.
-                    Using s_LockDBAndConfig.CreateWriteLock
+                    Using SPIReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
                         ' The check applies only on non-MFT machines and only when the update
                         ' comes from another machine. It refuses the update when this machine has
                         ' user config enabled for s_DBGuid.
-                        If Not cMELRADEX.IsMFT AndAlso Not MachineName.LocalMachine.ComputerNameUpper = SourceMachine.ToUpperInvariant Then
+                        If Not cSPI.IsMFT AndAlso Not MachineName.LocalMachine.ComputerNameUpper = SourceMachine.ToUpperInvariant Then
                             Dim lFoundCpe = (From s In s_DBConfig.ServiceConfigs
                                               Where s.ComputerName.ToUpperInvariant = MachineName.LocalMachine.ComputerNameUpper And
                                           s.DBGUID = s_DBGuid AndAlso ((s.Flags And DBAgentConfig.ServiceConfigFlags.UserConfigEnabled) <> 0)
                                               Select True).FirstOrDefault
                             ' The Using block releases the lock before the Catch block attaches
                             ' and rethrows the error.
-                            If lFoundCpe Then Throw New MELRADEXException(cMELRADEX, Nothing, 0, MELRADEX_Msg(6961), EventSeverity.Error, EventCategory.Configuration, "")
+                            If lFoundCpe Then Throw New SPIException(cSPI, Nothing, 0, SPI_Msg(6961), EventSeverity.Error, EventCategory.Configuration, "")
                         End If
 
                         lFnRet = MergeInUpdates(DBUpdates, lCurrentDBGuid)
@@ -75,17 +75,17 @@ Partial Public Class MELRADEXComConfig
                         If lFnRet Then
                             RemoveObsoleteServiceConfigClasses()
 
-                            If cMELRADEX.ProductCategory <> ProductCategories.Hub Then UpdateLocalDBFromMerge(lCurrentDBGuid)
+                            If cSPI.ProductCategory <> ProductCategories.Hub Then UpdateLocalDBFromMerge(lCurrentDBGuid)
                         End If
                     End Using
                 End If
             End If
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            cMELRADEX.MELRADEXExit(lTraceId)
+            cSPI.SPIExit(lTraceId)
         End Try
         Return lFnRet
     End Function

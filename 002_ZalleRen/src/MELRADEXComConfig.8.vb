@@ -2,13 +2,13 @@ Option Explicit On
 
 Imports System.Collections.Generic
 Imports System.Linq
-Imports MELRADEXStdBaseWLib
-Imports MELRADEXStdBaseLib
-Imports MELRADEXStdEnumLib
-Imports MELRADEXStdEnumLib.MFTEnums
+Imports SPIStdBaseWLib
+Imports SPIStdBaseLib
+Imports SPIStdEnumLib
+Imports SPIStdEnumLib.MFTEnums
 Imports SPIDBLib
 
-Partial Public Class MELRADEXComConfig
+Partial Public Class SPIComConfig
     Implements IDisposable
 
     ''' <summary>
@@ -72,12 +72,12 @@ Partial Public Class MELRADEXComConfig
             'Delete JobStreamInstruction, JobSteps and SuperJobs after deleting rest of DB. Add DBGuid and Job Schedule flags to keep, then add rest.
             'Clear Job Schedule flags to delete.  Delete before rest of DB.  If was being scanned, change it to User Alert and send AlertMessage.
 
-            EnterExitStackDepth = cMELRADEX.MELRADEXEnter("MELRADEXComConfig." & System.Reflection.MethodBase.GetCurrentMethod.Name, MELRADEXBase.EnterExitTraceLevels.Debug)
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then
+            EnterExitStackDepth = cSPI.SPIEnter("SPIComConfig." & System.Reflection.MethodBase.GetCurrentMethod.Name, SPIBase.EnterExitTraceLevels.Debug)
+            If cSPI.cSPILog.LogIsActive Then
                 ' Bit 128 of DetailLevel, DebugMode or m_TraceConfigChanges each turn on the dump.
                 ' Dumping every row is costly, so it is kept behind these checks.
-                If cMELRADEX.DebugMode OrElse m_TraceConfigChanges OrElse (cMELRADEX.cMELRADEXLog.DetailLevel And 128) <> 0 Then
-                    cMELRADEX.cMELRADEXLog.InsertMsg("Original s_DBConfig: " & Environment.NewLine & MELRADEXAdoNet.DisplayDatasetRows(s_DBConfig, True), True, True)
+                If cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And 128) <> 0 Then
+                    cSPI.cSPILog.InsertMsg("Original s_DBConfig: " & Environment.NewLine & SPIAdoNet.DisplayDatasetRows(s_DBConfig, True), True, True)
                 End If
             End If
 
@@ -99,13 +99,13 @@ Partial Public Class MELRADEXComConfig
             If SrcDBRow Is Nothing Then
                 'Following happens for TestingMode only
 
-                If cMELRADEX.cMELRADEXLog.LogIsActive Then _
-                    cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Adding database record DBGuid={0}, Description={1}", SrcDB.DBGUID, SrcDB.Description), True, True)
+                If cSPI.cSPILog.LogIsActive Then _
+                    cSPI.cSPILog.InsertMsg(String.Format("Adding database record DBGuid={0}, Description={1}", SrcDB.DBGUID, SrcDB.Description), True, True)
 
                 ' A new record takes the whole incoming row, key included, so it keeps the same
                 ' DBGUID as the update.
                 SrcDBRow = s_DBConfig.SourceDatabases.NewSourceDatabasesRow
-                MELRADEXAdoNet.CopyDataRow(DBUpdates.SourceDatabases, SrcDB, SrcDBRow)
+                SPIAdoNet.CopyDataRow(DBUpdates.SourceDatabases, SrcDB, SrcDBRow)
                 s_DBConfig.SourceDatabases.AddSourceDatabasesRow(SrcDBRow)
                 AgentsUpdated = True
             Else
@@ -125,10 +125,10 @@ Partial Public Class MELRADEXComConfig
                 With SrcDBRow
                     ' RowState is read after VerifyRowChanged, so its outcome decides whether this
                     ' update alone notifies agents.
-                    MELRADEXAdoNet.VerifyRowChanged(cMELRADEX, s_DBConfig.SourceDatabases, SrcDBRow)
+                    SPIAdoNet.VerifyRowChanged(cSPI, s_DBConfig.SourceDatabases, SrcDBRow)
                     If .RowState <> DataRowState.Unchanged Then
-                        If cMELRADEX.cMELRADEXLog.LogIsActive Then _
-                            cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Updated database record DBGuid={0}, Description={1}", SrcDB.DBGUID, SrcDB.Description), True, True)
+                        If cSPI.cSPILog.LogIsActive Then _
+                            cSPI.cSPILog.InsertMsg(String.Format("Updated database record DBGuid={0}, Description={1}", SrcDB.DBGUID, SrcDB.Description), True, True)
                         '_SourceDB Instance information could have been updated -- agents need to be notified
                         AgentsUpdated = True
                     End If
@@ -206,7 +206,7 @@ Partial Public Class MELRADEXComConfig
                 ' Rows for any other database are dropped, so one call can never change another
                 ' database's computers.
                 If Service.DBGUID <> UpdateDBGuid Then
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Ignoring ServiceConfig for {0}, ServiceConfigId={1}, for unexpected DBGUID={2}", Service.ComputerName, Service.ServiceConfigId, Service.DBGUID), True, True)
+                    If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("Ignoring ServiceConfig for {0}, ServiceConfigId={1}, for unexpected DBGUID={2}", Service.ComputerName, Service.ServiceConfigId, Service.DBGUID), True, True)
                 Else
                     ' Upper-invariant so that "srv1" and "SRV1" hit the same s_ServiceConfigs
                     ' entry.
@@ -260,8 +260,8 @@ Partial Public Class MELRADEXComConfig
                             ' before DBDateZero while the local side is after it. Example:
                             ' incoming 10:05 vs local 10:00 gives True; equal dates give False.
                             CurrentIsOutdated = (
-                                                UpdateServerAlterDate <= MELRADEXBase.DBDateZero AndAlso
-                                                UpdateAgentAlterDate > MELRADEXBase.DBDateZero
+                                                UpdateServerAlterDate <= SPIBase.DBDateZero AndAlso
+                                                UpdateAgentAlterDate > SPIBase.DBDateZero
                                                 ) OrElse UpdateServerAlterDate > UpdateAgentAlterDate
                         End If
 
@@ -283,8 +283,8 @@ Partial Public Class MELRADEXComConfig
                             ' The same comparison as for AgentConfigs, applied to the latest
                             ' AgentConnections date reached through each side's AgentConfigs.
                             CurrentIsOutdated = (
-                                                UpdateServerAlterDate <= MELRADEXBase.DBDateZero AndAlso
-                                                UpdateAgentAlterDate > MELRADEXBase.DBDateZero
+                                                UpdateServerAlterDate <= SPIBase.DBDateZero AndAlso
+                                                UpdateAgentAlterDate > SPIBase.DBDateZero
                                                 ) OrElse UpdateServerAlterDate > UpdateAgentAlterDate
                         End If
                         ' Select True with FirstOrDefault gives True if any incoming connection
@@ -309,7 +309,7 @@ Partial Public Class MELRADEXComConfig
                         If Not CurrentIsOutdated Then
                             'We are keeping current ServiceConfigId. All merges are to first (earliest) one found.
 
-                            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Ignoring current ServiceConfig update for '{0}' ", ComputerNameUpper), True, True)
+                            If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("Ignoring current ServiceConfig update for '{0}' ", ComputerNameUpper), True, True)
                             'Replacing individual ServiceConfigIds with first (earliest) one if there were multiple
                             OldToNewServiceConfigId.Add(Service.ServiceConfigId, ExistingServiceConfig.ServiceConfigsRow.ServiceConfigId)
                         ElseIf MergeExistingServiceConfig(ExistingServiceConfig, OldToNewServiceConfigId, Service, ComputerNameUpper, DBUpdates, FindNewComputers) Then
@@ -326,7 +326,7 @@ Partial Public Class MELRADEXComConfig
                                              Where c.ComputerName.ToUpperInvariant = ComputerNameUpper
                                              Select c).FirstOrDefault
                         If ServiceConfig IsNot Nothing Then
-                            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Removing old ServiceConfigId={0} for {1}", ServiceConfig.ServiceConfigId, ServiceConfig.ComputerName), True, True)
+                            If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("Removing old ServiceConfigId={0} for {1}", ServiceConfig.ServiceConfigId, ServiceConfig.ComputerName), True, True)
                             ServiceConfig.Delete()
                             ' AcceptChanges on the whole dataset commits every pending change made
                             ' so far, including the SourceDatabases update above. Afterwards those
@@ -338,13 +338,13 @@ Partial Public Class MELRADEXComConfig
                         'ServiceConfig was not found, either is truly new or being renamed and AlterDate is later, or ServiceConfigId has changed.
 
 
-                        If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Adding ServiceConfig and AgentConfigs for '{0}'", ComputerNameUpper), True, True)
+                        If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("Adding ServiceConfig and AgentConfigs for '{0}'", ComputerNameUpper), True, True)
 
                         'No existing ServiceConfig for this computer.  Add it.
                         Dim Add = s_DBConfig.ServiceConfigs.NewServiceConfigsRow
                         ' CopyDataRow copies the incoming ServiceConfigId as well, so AgentConfigs
                         ' copied below still match it.
-                        MELRADEXAdoNet.CopyDataRow(DBUpdates.ServiceConfigs, Service, Add)
+                        SPIAdoNet.CopyDataRow(DBUpdates.ServiceConfigs, Service, Add)
                         s_DBConfig.ServiceConfigs.AddServiceConfigsRow(Add)
                         NewServiceConfigs.Add(Add.ServiceConfigId)
                         AgentsUpdated = True
@@ -356,8 +356,8 @@ Partial Public Class MELRADEXComConfig
                                                Select a).ToList
                         For Each Agent In AddAgentConfigs
                             Dim AddAgent = s_DBConfig.AgentConfigs.NewAgentConfigsRow
-                            MELRADEXAdoNet.CopyDataRow(DBUpdates.AgentConfigs, Agent, AddAgent)
-                            If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(String.Format("Adding AgentConfigs AgentConfigId={0} for '{1}'", AddAgent.AgentConfigId, ComputerNameUpper), True, True)
+                            SPIAdoNet.CopyDataRow(DBUpdates.AgentConfigs, Agent, AddAgent)
+                            If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("Adding AgentConfigs AgentConfigId={0} for '{1}'", AddAgent.AgentConfigId, ComputerNameUpper), True, True)
                             s_DBConfig.AgentConfigs.AddAgentConfigsRow(AddAgent)
                         Next
                         'Outbound connections must be added in after all Service and Agent Configs have been merged in.
@@ -381,11 +381,11 @@ Partial Public Class MELRADEXComConfig
             ' Commits only ServiceConfigs. Pending changes in other tables keep their RowState.
             s_DBConfig.ServiceConfigs.AcceptChanges()
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             ' Rethrown after attaching, so callers see the failure and no result is returned.
             Throw
         Finally
-            cMELRADEX.MELRADEXExit(EnterExitStackDepth)
+            cSPI.SPIExit(EnterExitStackDepth)
         End Try
         ' Also returned after Exit Try, with whatever the loop and the SourceDatabases step had
         ' set.

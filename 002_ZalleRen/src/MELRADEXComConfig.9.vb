@@ -6,18 +6,18 @@ Imports System.ServiceModel.Channels
 Imports System.ServiceModel.Description
 Imports System.Text
 
-Imports SPIDBLib.MELRADEXDelimited
-Imports MELRADEXStdBaseLib.MELRADEXGenFormatArgs
-Imports MELRADEXStdEnumLib.MFTEnums
-Imports MELRADEXStdBaseLib.MELRADEXBase
+Imports SPIDBLib.SPIDelimited
+Imports SPIStdBaseLib.SPIGenFormatArgs
+Imports SPIStdEnumLib.MFTEnums
+Imports SPIStdBaseLib.SPIBase
 Imports System.Net.NetworkInformation
 
-Imports SPIDBLib.MELRADEXAdoNet
+Imports SPIDBLib.SPIAdoNet
 
-Imports MELRADEXStdBaseLib
-Imports MELRADEXStdBaseWLib
+Imports SPIStdBaseLib
+Imports SPIStdBaseWLib
 
-Partial Public Class MELRADEXComConfig
+Partial Public Class SPIComConfig
     Implements IDisposable
 
 #Region "    Network Adapters"
@@ -25,16 +25,16 @@ Partial Public Class MELRADEXComConfig
     Public ReadOnly Property AllAdapters() As ObservableCollection(Of NetAdapterConfig)
         Get
             ' Double-checked build: the common path only needs the read lock.
-            Using MELRADEXReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
+            Using SPIReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
                 If _AllAdapters IsNot Nothing Then Return _AllAdapters
             End Using
             ' The read lock is released before the write lock is taken, so another thread may
             ' have built the list in between. That is why _AllAdapters is tested again here.
-            Using MELRADEXReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
+            Using SPIReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
                 If _AllAdapters Is Nothing Then
                     Dim anySelected As Boolean = False
                     _AllAdapters = New ObservableCollection(Of NetAdapterConfig)
-                    Dim sc As ServerServiceConfig = FindOrCreateServiceConfig(MachineName.LocalMachine.ComputerName, "", AgentConfig_Flags.FilterItem, BindingTypes.Net, EncryptionTypes.None, 0I, Server_ServiceConfigsFlags.None)
+                    Dim sc As ServiceConfig = FindOrCreateServiceConfig(MachineName.LocalMachine.ComputerName, "", AgentConfig_Flags.FilterItem, BindingTypes.Net, EncryptionTypes.None, 0I, Server_ServiceConfigsFlags.None)
                     If sc IsNot Nothing Then
                         Dim sl As New SortedList(Of String, NetAdapterConfig)(16I)
                         Dim adapterTypesAdded As New HashSet(Of System.Net.NetworkInformation.NetworkInterfaceType)
@@ -42,8 +42,8 @@ Partial Public Class MELRADEXComConfig
                             Select Case n.NetworkInterfaceType
                                 ' Loopback and Tunnel interfaces are skipped because their
                                 ' Case branches are empty.
-                                Case NetworkInformation.NetworkInterfaceType.Loopback
-                                Case NetworkInformation.NetworkInterfaceType.Tunnel
+                                Case System.Net.NetworkInformation.NetworkInterfaceType.Loopback
+                                Case System.Net.NetworkInformation.NetworkInterfaceType.Tunnel
                                 Case Else
                                     ' One type row is made per interface type present on this
                                     ' machine, however many adapters share that type.
@@ -52,7 +52,7 @@ Partial Public Class MELRADEXComConfig
                                         ' The message text is part of the stored AdapterId.
                                         ' Changing message 6963 leaves the old type rows
                                         ' unmatched and adds new ones.
-                                        Dim adaptertype As String = MELRADEX_Msg(6963) & n.NetworkInterfaceType.ToString
+                                        Dim adaptertype As String = SPI_Msg(6963) & n.NetworkInterfaceType.ToString
                                         Dim fdr = From a In s_DBConfig.NetAdapters Where a.AdapterId = adaptertype Select a
                                         Dim dbr As DBAgentConfig.NetAdaptersRow = fdr.FirstOrDefault
                                         If dbr Is Nothing Then
@@ -129,8 +129,8 @@ Partial Public Class MELRADEXComConfig
                 ' This is a quick test made without the lock. Unchanged rows skip the
                 ' verification entirely.
                 If au.m_NetAdapterRow.RowState <> DataRowState.Unchanged Then
-                    Using MELRADEXReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
-                        VerifyRowChanged(cMELRADEX, s_DBConfig.NetAdapters, au.m_NetAdapterRow)
+                    Using SPIReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
+                        VerifyRowChanged(cSPI, s_DBConfig.NetAdapters, au.m_NetAdapterRow)
                     End Using
                     ' RowState is read again after VerifyRowChanged. Only a row that is still
                     ' not Unchanged then counts, and the loop stops at the first one.
@@ -194,13 +194,13 @@ Partial Public Class MELRADEXComConfig
                     End If
                 Next au
             End If
-            If cMELRADEX.cMELRADEXLog.LogIsActive Then
+            If cSPI.cSPILog.LogIsActive Then
                 Dim msg As New StringBuilder(8000)
                 msg.AppendLine("ListenAdapterList: ")
                 For Each a As NetAdapterConfig In _ListenAdapterList
                     msg.AppendLine(a.ToString)
                 Next
-                cMELRADEX.cMELRADEXLog.InsertMsg(msg.ToString, True, True)
+                cSPI.cSPILog.InsertMsg(msg.ToString, True, True)
                 msg = Nothing
             End If
             Return _ListenAdapterList
@@ -214,7 +214,7 @@ Partial Public Class MELRADEXComConfig
     Public Sub UpdateBinding(ByVal CustomBinding As CustomBinding, ByVal BindingType As BindingTypes, ByVal FullEndpointName As String)
         Dim iEnter As Integer
         Try
-            iEnter = cMELRADEX.MELRADEXEnter("MELRADEXComConfig.UpdateBinding", EnterExitTraceLevels.Normal)
+            iEnter = cSPI.SPIEnter("SPIComConfig.UpdateBinding", EnterExitTraceLevels.Normal)
 
             ' Bindings of other types are left unchanged.
             If BindingType = BindingTypes.Net Then
@@ -229,7 +229,7 @@ Partial Public Class MELRADEXComConfig
                         .MaxPendingChannels = 50I
                         ' At most 20 messages may be unacknowledged in the transfer window.
                         .MaxTransferWindowSize = 20I
-                        If cMELRADEX.cMELRADEXLog.LogIsActive Then
+                        If cSPI.cSPILog.LogIsActive Then
                             Dim sb As New StringBuilder(4096I)
                             sb.Append("ReliableSessionBindingElement ")
                             sb.AppendFormat("AcknowledgementInterval={0}", .AcknowledgementInterval)
@@ -244,7 +244,7 @@ Partial Public Class MELRADEXComConfig
                             sb.AppendFormat(", MaxRetryCount={0:n0}", .MaxRetryCount)
                             sb.AppendFormat(", MaxTransferWindowSize={0:n0}", .MaxTransferWindowSize)
                             sb.AppendFormat(", ReliableMessagingVersion={0}", .ReliableMessagingVersion.ToString)
-                            cMELRADEX.cMELRADEXLog.InsertMsg(sb.ToString, True, True)
+                            cSPI.cSPILog.InsertMsg(sb.ToString, True, True)
                         End If
                     End With
                 End If
@@ -264,7 +264,7 @@ Partial Public Class MELRADEXComConfig
                     ' connection is reused past that age.
                     .ConnectionPoolSettings.LeaseTimeout = .ConnectionPoolSettings.IdleTimeout
                     .MaxPendingAccepts = 50I
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then
+                    If cSPI.cSPILog.LogIsActive Then
                         Dim sb As New StringBuilder(4096I)
                         sb.AppendFormat("TcpTransportBindingElement ChannelInitializationTimeout={0}", .ChannelInitializationTimeout)
                         sb.AppendFormat(", ConnectionBufferSize={0:n0}", .ConnectionBufferSize)
@@ -296,19 +296,19 @@ Partial Public Class MELRADEXComConfig
                             sb.AppendFormat(", LeaseTimeout={0}", .ConnectionPoolSettings.LeaseTimeout)
                             sb.AppendFormat(", MaxOutboundConnectionsPerEndpoint={0:n0}", .ConnectionPoolSettings.MaxOutboundConnectionsPerEndpoint)
                         End If
-                        cMELRADEX.cMELRADEXLog.InsertMsg(sb.ToString, True, True)
+                        cSPI.cSPILog.InsertMsg(sb.ToString, True, True)
                     End If
                 End With
 
             End If
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             Throw
         Finally
-            ' The value from MELRADEXEnter is handed back here on every path, including a
+            ' The value from SPIEnter is handed back here on every path, including a
             ' rethrown exception.
-            cMELRADEX.MELRADEXExit(iEnter)
+            cSPI.SPIExit(iEnter)
         End Try
 
     End Sub

@@ -6,45 +6,39 @@ Imports System.IO
 Imports System.Data
 Imports System.Data.SqlClient
 Imports SPIDBLib
-Imports MELRADEXStdBaseLib
-Imports MELRADEXStdBaseLib.MELRADEXBase
-Imports MELRADEXStdBaseWLib
-Imports MELRADEXStdEnumLib
-Imports MELRADEXLicenseLib
-Imports MELRADEXLicenseLib.MELRADEXCrypto
+Imports SPIStdBaseLib
+Imports SPIStdBaseLib.SPIBase
+Imports SPIStdBaseWLib
+Imports SPIStdEnumLib
+Imports SPILicenseLib
+Imports SPILicenseLib.SPICrypto
 Imports System.Runtime.InteropServices
 Imports System.Security.Cryptography
 Imports System.Threading.Thread
 
-Partial Public Class MELRADEXComConfig
+Partial Public Class SPIComConfig
     Implements IDisposable
-    Private Const ModuleName As String = "MELRADEXComConfig"
-    Dim m_TraceConfigChanges As Boolean
-    Private _ServiceName_FileIOService As String
+    Private Const ModuleName As String = "SPIComConfig"
     Public ReadOnly Property ServiceName_FileIOService As String
         Get
             Return _ServiceName_FileIOService
         End Get
     End Property
-    Private _ServiceName_UdpFileIOService As String
     Public ReadOnly Property ServiceName_UdpFileIOService As String
         Get
             Return _ServiceName_UdpFileIOService
         End Get
     End Property
-    Private _ServiceName_JrnlService As String
     Public ReadOnly Property ServiceName_JrnlService As String
         Get
             Return _ServiceName_JrnlService
         End Get
     End Property
-    Private _ServiceName_StatusService As String
     Public ReadOnly Property ServiceName_StatusService As String
         Get
             Return _ServiceName_StatusService
         End Get
     End Property
-    Private _ServiceName_HubService As String
     Public ReadOnly Property ServiceName_HubService As String
         Get
             Return _ServiceName_HubService
@@ -53,7 +47,6 @@ Partial Public Class MELRADEXComConfig
 
 
     '--  Configuration in a database --
-    Friend s_DBConfig As DBAgentConfig
     Public ReadOnly Property DBConfigLoaded As Boolean
         Get
             ' True once s_DBConfig has been assigned.
@@ -62,26 +55,18 @@ Partial Public Class MELRADEXComConfig
     End Property
 
     'Current config structures 
-    Friend s_LockDBAndConfig As MELRADEXReaderWriterLockSlim  'changes to database and config changes
-    Friend s_ServiceConfigs As Dictionary(Of String, ServiceConfig)
     Public ReadOnly Property DBSchemaVersion As Integer
         Get
             Return 1
         End Get
     End Property
-    Private m_ComputerConfigs As Dictionary(Of String, ComputerConfig)
 
     'Any non file databases such as databases on sql servers
-    Friend s_DBGuid As Guid   'internal handle to non file databases
 
-    Private _PortDescription As String
     Private _UseXMLDB As Boolean
     Friend m_ForClientProgram As Boolean
     Private _ForLocalConfigUtility As Boolean
-    Private _ProductId As MELRADEXBase.ProductIds
-    Private _ProductCategory As MELRADEXBase.ProductCategories
     Private _AllAdapters As ObservableCollection(Of NetAdapterConfig)
-    Private _UseAllAdapters As Boolean
     Friend _ListenAdapterList As List(Of NetAdapterConfig)
     Private disposedValue As Boolean
 
@@ -114,8 +99,8 @@ Partial Public Class MELRADEXComConfig
         Dim EnterToken As Integer
         Try
             ' If this call throws, EnterToken stays 0, and the Finally still passes that 0 to
-            ' MELRADEXExit.
-            EnterToken = cMELRADEX.MELRADEXEnter("ServiceConfig.CloneDBtoXML", MELRADEXBase.EnterExitTraceLevels.Normal)
+            ' SPIExit.
+            EnterToken = cSPI.SPIEnter("ServiceConfig.CloneDBtoXML", SPIBase.EnterExitTraceLevels.Normal)
 
             Dim cfgagt As ServiceConfig
             ' Only this row's DBGUID is used, and only as the source for the clone.
@@ -123,7 +108,7 @@ Partial Public Class MELRADEXComConfig
 
             ' With an empty list, no route servers are added.
             If ServerNameList.Count > 0 Then
-                Using MELRADEXReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
+                Using SPIReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
                     Dim ServiceConfigId As Guid
                     ' FirstOrDefault gives Guid.Empty when every row has a name that is in the
                     ' list.
@@ -170,7 +155,7 @@ Partial Public Class MELRADEXComConfig
             End Using
 
             'Sign the document
-            Using lic = New MELRADEXLicense(cMELRADEX)
+            Using lic = New SPILicense(cSPI)
                 'Sign the xml text
                 Dim SXML As New Signing
                 ' Signing happens after the XML is written, so the signature covers the
@@ -180,11 +165,11 @@ Partial Public Class MELRADEXComConfig
             End Using
 
         Catch ex As Exception
-            MELRADEX_AssertErrAttach(ex, "", "")
+            SPI_AssertErrAttach(ex, "", "")
             ' Throw with no argument keeps the original stack trace.
             Throw
         Finally
-            cMELRADEX.MELRADEXExit(EnterToken)
+            cSPI.SPIExit(EnterToken)
         End Try
     End Function
 
@@ -192,7 +177,7 @@ Partial Public Class MELRADEXComConfig
     Public Function CloneConfigDataset() As DBAgentConfig
         Dim db As DBAgentConfig
         ' The read lock keeps writers from changing s_DBConfig while it is being copied.
-        Using MELRADEXReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
+        Using SPIReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
             db = s_DBConfig.Copy
             ' These are cleared on the copy only; s_DBConfig keeps its key and adapters.
             db.SourceDatabases.Item(0).PublicKey = ""

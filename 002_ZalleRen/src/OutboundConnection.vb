@@ -1,7 +1,7 @@
-Imports MELRADEXStdBaseLib.MELRADEXCollections
-Imports MELRADEXBase = MELRADEXStdBaseLib.MELRADEXBase
-Imports MELRADEXStdEnumLib
-Imports MELRADEXStdBaseWLib
+Imports SPIStdBaseLib.SPICollections
+Imports SPIBase = SPIStdBaseLib.SPIBase
+Imports SPIStdEnumLib
+Imports SPIStdBaseWLib
 Imports System.Text
 
 Public Class OutboundConnection
@@ -9,20 +9,20 @@ Public Class OutboundConnection
 
     Private m_ComputerConfig As ComputerConfig
 
-    Public Property LastDestFailureTime As Date = MELRADEXBase.DBDateZero
+    Public Property LastDestFailureTime As Date = SPIBase.DBDateZero
 
 
     '------------------ Start of ConnectionConfig Properties ------------------------------------------
     Public ReadOnly Property PortDescription As String
         Get
-            Return m_ComputerConfig.clsMELRADEXComConfig.PortDescription
+            Return m_ComputerConfig.clsSPIComConfig.PortDescription
         End Get
     End Property
     Public ReadOnly Property NeedRoutingService As Boolean
     Public ReadOnly Property RouteServiceConfigId As Guid
     Public ReadOnly Property Priority As Byte
     Public ReadOnly Property Compression As Byte
-    Public Property PerformanceTestDate As Date = MELRADEXBase.DBDateZero
+    Public Property PerformanceTestDate As Date = SPIBase.DBDateZero
     Public ReadOnly Property Latency As Single
     Public ReadOnly Property BestBytesPerMS As Single
 
@@ -146,7 +146,7 @@ Public Class OutboundConnection
             ' NetTcp metadata variants, HTTPS and SOAP over UDP all fall back to 80.
             If LPort = 0 Then
                 If IsNetTcp Then
-                    LPort = m_ComputerConfig.clsMELRADEXComConfig.DefaultTCPPort
+                    LPort = m_ComputerConfig.clsSPIComConfig.DefaultTCPPort
                 Else
                     LPort = 80 ' Default port of HTTP/HTTPs
                 End If
@@ -199,18 +199,18 @@ Public Class OutboundConnection
     Public Function BaseAddrList() As List(Of Uri)
         '
         ' Based on Adapter configuration, return the list of addresses that we should listen on.
-        ' If MELRADEX Data.ini C_UseAllAdapters is set the use all adapters otherwise
-        ' return the addresses for selected adapters from MELRADEXConfig
+        ' If SPI Data.ini C_UseAllAdapters is set the use all adapters otherwise
+        ' return the addresses for selected adapters from SPIConfig
         '
         Dim addrList As New List(Of Uri)
 
         ' Named pipes are local only, so the adapter selection does not apply and a single local
         ' address is returned.
-        If (m_ComputerConfig.clsMELRADEXComConfig.UseAllAdapters) OrElse (BindingType = MFTEnums.BindingTypes.NamedPipes) Then
+        If (m_ComputerConfig.clsSPIComConfig.UseAllAdapters) OrElse (BindingType = MFTEnums.BindingTypes.NamedPipes) Then
             addrList.Add(BaseUri())
         Else
             Dim AllAdapters() As Net.NetworkInformation.NetworkInterface = Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces()
-            Dim DistinctAdapterList As List(Of NetAdapterConfig) = m_ComputerConfig.clsMELRADEXComConfig.ListenAdapterList
+            Dim DistinctAdapterList As List(Of NetAdapterConfig) = m_ComputerConfig.clsSPIComConfig.ListenAdapterList
 
             Dim Adapter As NetAdapterConfig
 
@@ -258,7 +258,7 @@ Public Class OutboundConnection
                         LogV.Append(Environment.NewLine)
                         LogV.AppendFormat("Returning IP Address={0}", IPv6Addr)
                     End If
-                    If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg(LogV.ToString, True, True)
+                    If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(LogV.ToString, True, True)
                 End If
             Next
         End If
@@ -336,7 +336,7 @@ Public Class OutboundConnection
             End If
         End If
         ' This is logged last so that ToString sees the fully merged values.
-        If cMELRADEX.cMELRADEXLog.LogIsActive Then cMELRADEX.cMELRADEXLog.InsertMsg("New: " & Me.ToString, True, True)
+        If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("New: " & Me.ToString, True, True)
     End Sub
     Public Overrides Function ToString() As String
         Dim BaseAddr As String
@@ -345,7 +345,7 @@ Public Class OutboundConnection
             ' message 5739 instead of failing the log line.
             BaseAddr = BaseUri().ToString
         Catch ex As Exception
-            BaseAddr = MELRADEX_Msg(5739)
+            BaseAddr = SPI_Msg(5739)
         End Try
         Dim LogV As New StringBuilder(8000)
         LogV.AppendFormat("OutboundConnection BindingType={0}, AccessName={1}, Port={2}, PortResolved={3}{4}" &
@@ -372,9 +372,9 @@ Public Class OutboundConnection
         Get
             ' An entry without an access name shows message 4859 in place of address details.
             If Len(AccessName) = 0 Then
-                Return MELRADEX_Msg(4859)
+                Return SPI_Msg(4859)
             ElseIf BindingType = MFTEnums.BindingTypes.NamedPipes Then
-                Return String.Format(MELRADEX_Msg(4860), AccessName, BindingTypeShortName)
+                Return String.Format(SPI_Msg(4860), AccessName, BindingTypeShortName)
             Else
                 Dim EncShortName As String = ConnectionConfig.EncryptionShortName(EncryptionType)
                 ' The port shown is the resolved one, so an unset port displays as its default.

@@ -136,11 +136,11 @@ Public Class ServiceConfig
         End Set
     End Property
 
-    Public Property CertFindType As Security.Cryptography.X509Certificates.X509FindType
+    Public Property CertFindType As X509Certificates.X509FindType
         Get
-            Return CType(ServiceConfigsRow.CertFindType, Security.Cryptography.X509Certificates.X509FindType)
+            Return CType(ServiceConfigsRow.CertFindType, X509Certificates.X509FindType)
         End Get
-        Set(value As Security.Cryptography.X509Certificates.X509FindType)
+        Set(value As X509Certificates.X509FindType)
             If value <> ServiceConfigsRow.CertFindType Then
                 ServiceConfigsRow.CertFindType = value
                 OnPropertyChanged("CertFindType")
