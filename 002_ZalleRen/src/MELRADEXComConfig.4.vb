@@ -59,9 +59,9 @@ Partial Public Class SPIComConfig
 
             ' A 32-bit install writes its keys under Wow6432Node, so that location is tried when
             ' the normal one is absent.
-            lRegistry = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("\Software\BravaDor\" & regKeyName, False)
+            lRegistry = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\BravaDor\" & regKeyName, False)
             If lRegistry Is Nothing Then
-                lRegistry = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("\Software\Wow6432Node\BravaDor\" & regKeyName, False)
+                lRegistry = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Wow6432Node\BravaDor\" & regKeyName, False)
             End If
             If lRegistry Is Nothing Then
                 If SPIBaseSource.cSPI.cSPILog.LogIsActive Then SPIBaseSource.cSPI.cSPILog.InsertMsg("No remote configuration registry key found for: " & regKeyName, True, True)

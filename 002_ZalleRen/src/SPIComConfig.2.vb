@@ -85,12 +85,12 @@ Partial Public Class SPIComConfig : Implements IDisposable
                 ' Create the service configs with no LDAPID set and no SaveId set
                 '***
                 For Each sc As DBAgentConfig.ServiceConfigsRow In ImportDB.ServiceConfigs.Rows
-                    ' A local row matches when its DBGUID is null or equals the imported row's
-                    ' DBGUID. The first one after ordering is updated in place rather than
-                    ' duplicated.
+                    ' A local row of the same computer matches when its DBGUID is null or equals
+                    ' the imported row's DBGUID. The first one after ordering is updated in place
+                    ' rather than duplicated.
                     Dim ExistingSvcConfigRow = (From s In s_DBConfig.ServiceConfigs
-                                                Where s.IsDBGUIDNull OrElse
-                                                      s.DBGUID = sc.DBGUID
+                                                Where s.ComputerName = sc.ComputerName AndAlso (s.IsDBGUIDNull OrElse
+                                                      s.DBGUID = sc.DBGUID)
                                                 Order By s.DBGUID
                                                 Select s).FirstOrDefault()
                     If ExistingSvcConfigRow Is Nothing Then

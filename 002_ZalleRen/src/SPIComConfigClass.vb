@@ -77,9 +77,9 @@ Partial Public Class SPIComConfig
 
 				'remove AgentConfig that are not connected to the local ServiceConfig
 				Dim deleteListenersWithoutServices As Boolean = True
-				' With deleteListenersWithoutServices True, this condition matches every row, so
-				' all remaining AgentConfigs are removed.
-				For Each agentConfigId In (From a In SENECADB.AgentConfigs Where ((deleteListenersWithoutServices AndAlso a.Flags = (Flag.HasService + Flag.BindingTypeListener)) OrElse Not a.Flags = (Flag.HasService + Flag.BindingTypeListener)) Select id = a.AgentConfigId).ToList
+				' Only listeners flagged as having no service are removed; the other agents, and the
+				' connections that cascade from them, are saved.
+				For Each agentConfigId In (From a In SENECADB.AgentConfigs Where (deleteListenersWithoutServices AndAlso a.Flags = (Flag.HasService + Flag.BindingTypeListener)) Select id = a.AgentConfigId).ToList
 					Dim agentConfig = SENECADB.AgentConfigs.FindByAgentConfigId(agentConfigId)
 					If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("Removing AgentConfigs for AgentConfigId={0}, Flags={1}, ServiceConfigId={2}", agentConfig.AgentConfigId, CType(agentConfig.Flags, AgentConfig_Flags).ToString, agentConfig.ServiceConfigId.ToString), True, True)
 					agentConfig.Delete()

@@ -1536,6 +1536,7 @@ Public Class ServiceConfig
                                      Where c.AgentConfigId = AgentConfigId
                                      Select c).FirstOrDefault
                 If DeletedConfig Is Nothing Then
+                    If ListenPorts Is Nothing Then Return
                     DeletedConfig = (From c In ListenPorts
                                      Where c.AgentConfigId = AgentConfigId
                                      Select c).FirstOrDefault
