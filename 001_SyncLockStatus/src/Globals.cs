@@ -942,7 +942,7 @@ namespace SyncLockStatus
         /// </summary>
         private static string UserIdUppercase_name = (Environment.UserDomainName + "\\" + Environment.UserName).ToUpperInvariant();
 
-        private static string m_ConnectionsUsers = "";
+        internal static string m_ConnectionsUsers = "";
 
         /// <summary>
         /// Returns true only when the identity list changed, so the caller knows to resubscribe.
