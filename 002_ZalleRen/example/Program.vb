@@ -49,6 +49,7 @@ Module Program
         Dim Signed As New SignedXml(Doc)
         Signed.LoadXml(CType(Doc.GetElementsByTagName("Signature")(0), XmlElement))
         Console.WriteLine($"Z4 export: {Exported.Length} characters, servers {String.Join(", ", From n As XmlNode In Doc.GetElementsByTagName("ComputerName") Select n.InnerText)}, signature valid={Signed.CheckSignature(Key)}")
+        Part2.Run(args(0))
         Return 0
     End Function
 

@@ -707,7 +707,7 @@ Done:
                 Dim PortNumber As Integer = AgentConfig.a.PortNumber
                 Dim EncryptionType As Integer
                 If PortNumber = 0 Then
-                    PortNumber = clsSPIComConfig.DefaultTCPPort
+                    PortNumber = If(AgentConfig.a.BindingType = BindingTypes.NetTcp, clsSPIComConfig.DefaultTCPPort, 80)
                 End If
                 EncryptionType = AgentConfig.a.EncryptionType
                 If EncryptionType = 0 Then
@@ -782,7 +782,7 @@ Done:
                         Dim EncryptionType As Integer
                         Dim PortNumber As Integer = AgentConfig.PortNumber
                         If PortNumber = 0 Then
-                            PortNumber = clsSPIComConfig.DefaultTCPPort
+                            PortNumber = If(AgentConfig.BindingType = BindingTypes.NetTcp, clsSPIComConfig.DefaultTCPPort, 80)
                         End If
                         EncryptionType = AgentConfig.EncryptionType
                         If EncryptionType = 0 Then

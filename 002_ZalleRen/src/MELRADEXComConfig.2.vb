@@ -33,7 +33,6 @@ Partial Public Class SPIComConfig
         Dim oNetMsmqBinding As NetMsmqBinding
         Dim oNetNamedPipeBinding As NetNamedPipeBinding
         Dim oNetTcpBinding As NetTcpBinding
-        Dim oNetTcpContextBinding As NetTcpContextBinding
         Dim oPartnerBinding As Binding
         Dim oWSHttpBinding As WSHttpBinding
         Dim oWSFederationHttpBinding As WSFederationHttpBinding
@@ -240,7 +239,7 @@ Partial Public Class SPIComConfig
                                 If .Security.Transport IsNot Nothing Then
                                     sb.AppendFormat(", Transport.ProtectionLevel={0}", .Security.Transport.ProtectionLevel)
                                     sb.AppendFormat(", Transport.ClientCredentialType={0}", .Security.Transport.ClientCredentialType)
-                                    If .Security.Transport.ExtendedProtectionPolicy IsNot Nothing Then
+                                    If ExtendedProtectionPresent(.Security.Transport) Then
                                         sb.Append(", Transport.ExtendedProtectionPolicy=Present")
                                     End If
                                 End If
@@ -481,37 +480,7 @@ Partial Public Class SPIComConfig
 
                 Case MFTEnums.BindingTypes.NetTcpContextBinding
                     'NetTcpContextBinding
-                    oNetTcpContextBinding = New NetTcpContextBinding()
-                    With oNetTcpContextBinding
-                        .MaxBufferPoolSize = MaxMessageSize * 3I
-                        .MaxBufferSize = MaxMessageSize
-                        ' The context binding always allows 20000 connections, whatever the
-                        ' program id.
-                        .MaxConnections = 20000
-                        .MaxReceivedMessageSize = MaxMessageSize
-                        With .ReaderQuotas
-                            .MaxDepth = 32I
-                            .MaxStringContentLength = MaxMessageSize
-                            .MaxArrayLength = MaxMessageSize
-                            .MaxBytesPerRead = 32I * 1024I
-                            .MaxNameTableCharCount = 32I * 1024I
-                        End With
-                        .ReceiveTimeout = TimeSpan.FromMinutes(15)
-                        .ReliableSession.Enabled = True
-                        .ReliableSession.Ordered = OrderedDelivery
-                        If oSecurityAlgorithmSuite Is Nothing Then
-                            .Security.Mode = SecurityMode.None
-                        Else
-                            .Security.Mode = SecurityMode.Message
-                            .Security.Message.AlgorithmSuite = oSecurityAlgorithmSuite
-                        End If
-                        .Security.Message.ClientCredentialType = MessageCredentialType.Windows
-                        If SPIBaseSource.cSPI.DebugMode Then
-                            .SendTimeout = New TimeSpan(0, 5, 0)
-                            .OpenTimeout = New TimeSpan(0, 5, 0)
-                        End If
-                    End With
-                    oBinding = oNetTcpContextBinding
+                    oBinding = CreateNetTcpContextBinding(MaxMessageSize, OrderedDelivery, oSecurityAlgorithmSuite)
 
                 ' This case keeps the binding's default security settings. Neither
                 ' EncryptionOption nor the mapped suite is applied.
@@ -663,6 +632,55 @@ Partial Public Class SPIComConfig
         ' Reached only when a binding case completed. Unlisted types have already returned
         ' Nothing.
         Return oBinding
+    End Function
+
+    ''' <summary>
+    ''' The NetTcpContextBinding case of CreateBinding, in a method of its own so that a runtime without
+    ''' that class (Mono) fails only this case and still compiles CreateBinding.
+    ''' </summary>
+    Private Function CreateNetTcpContextBinding(ByVal MaxMessageSize As Integer, ByVal OrderedDelivery As Boolean, _
+                                                ByVal oSecurityAlgorithmSuite As SecurityAlgorithmSuite) As Binding
+        Dim oNetTcpContextBinding As NetTcpContextBinding
+        oNetTcpContextBinding = New NetTcpContextBinding()
+        With oNetTcpContextBinding
+            .MaxBufferPoolSize = MaxMessageSize * 3I
+            .MaxBufferSize = MaxMessageSize
+            ' The context binding always allows 20000 connections, whatever the
+            ' program id.
+            .MaxConnections = 20000
+            .MaxReceivedMessageSize = MaxMessageSize
+            With .ReaderQuotas
+                .MaxDepth = 32I
+                .MaxStringContentLength = MaxMessageSize
+                .MaxArrayLength = MaxMessageSize
+                .MaxBytesPerRead = 32I * 1024I
+                .MaxNameTableCharCount = 32I * 1024I
+            End With
+            .ReceiveTimeout = TimeSpan.FromMinutes(15)
+            .ReliableSession.Enabled = True
+            .ReliableSession.Ordered = OrderedDelivery
+            If oSecurityAlgorithmSuite Is Nothing Then
+                .Security.Mode = SecurityMode.None
+            Else
+                .Security.Mode = SecurityMode.Message
+                .Security.Message.AlgorithmSuite = oSecurityAlgorithmSuite
+            End If
+            .Security.Message.ClientCredentialType = MessageCredentialType.Windows
+            If SPIBaseSource.cSPI.DebugMode Then
+                .SendTimeout = New TimeSpan(0, 5, 0)
+                .OpenTimeout = New TimeSpan(0, 5, 0)
+            End If
+        End With
+        Return oNetTcpContextBinding
+    End Function
+
+    ''' <summary>
+    ''' Whether the transport has an extended protection policy, for CreateBinding's log. In a method
+    ''' of its own because Mono's TcpTransportSecurity lacks the property: there only this call
+    ''' fails (while the log is active), not the whole of CreateBinding.
+    ''' </summary>
+    Private Shared Function ExtendedProtectionPresent(ByVal Transport As TcpTransportSecurity) As Boolean
+        Return Transport.ExtendedProtectionPolicy IsNot Nothing
     End Function
 
 End Class

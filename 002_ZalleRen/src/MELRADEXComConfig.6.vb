@@ -111,7 +111,7 @@ Partial Public Class SPIComConfig
                     ' It will also have a control center, but this is special.
                     Dim LocalServiceConfigInConfig As DBAgentConfig.ServiceConfigsRow _
                         = (From s As DBAgentConfig.ServiceConfigsRow In s_DBConfig.ServiceConfigs
-                            Where s.ComputerName = LocalServiceConfigUpdateName
+                            Where s.ComputerName.ToUpperInvariant = LocalServiceConfigUpdateName
                             Select s).FirstOrDefault
                     If (LocalServiceConfigInConfig Is Nothing) Then
                         ' Add the config according the Primary Servers computer name
@@ -226,7 +226,7 @@ Partial Public Class SPIComConfig
                         If (AgentConfigList.Count <= 1 OrElse (AgentConfig.Flags And 64) <> 0) Then
                             ' Verify the Port Number IF it does not need to be done now.
                             Dim ActorPortNumber As Integer = AgentConfig.PortNumber
-                            ' Port 0 and encryption type 0 are replaced by defaults only for the
+                            ' Port 0 and encryption type 0 stand for the defaults, on both sides of the
                             ' match below. A newly added row still stores the update's raw values.
                             If (ActorPortNumber = 0) Then
                                 ActorPortNumber = DefaultTCPPort
@@ -242,8 +242,8 @@ Partial Public Class SPIComConfig
                             Dim AgentConfigInConfig As DBAgentConfig.AgentConfigsRow _
                                 = (From a As DBAgentConfig.AgentConfigsRow In s_DBConfig.AgentConfigs
                                    Where a.ServiceConfigId = LocalServiceConfigIdNew _
-                                       AndAlso a.PortNumber = ActorPortNumber _
-                                       AndAlso a.EncryptionType = EncryptionType
+                                       AndAlso If(a.PortNumber = 0, DefaultTCPPort, a.PortNumber) = ActorPortNumber _
+                                       AndAlso If(a.EncryptionType = 0, CInt(ConnectionConfig.DefaultEncryptionType), a.EncryptionType) = EncryptionType
                                    Select a).FirstOrDefault
                             ' An existing agent is found by service config, port and encryption
                             ' type, not by AgentConfigId, so the update may carry a different ID

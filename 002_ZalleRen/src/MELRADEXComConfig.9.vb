@@ -286,7 +286,7 @@ Partial Public Class SPIComConfig
                         sb.AppendFormat(", TransferMode={0}", .TransferMode)
                         sb.Append(Environment.NewLine)
                         sb.Append("    ")
-                        sb.AppendFormat("ExtendedProtectionPolicy={0}", If(.ExtendedProtectionPolicy Is Nothing, "Nothing", "Present"))
+                        sb.AppendFormat("ExtendedProtectionPolicy={0}", If(ExtendedProtectionPresent(tcp), "Present", "Nothing"))
                         sb.AppendFormat(", HostNameComparisonMode={0}", .HostNameComparisonMode)
                         If .ConnectionPoolSettings IsNot Nothing Then
                             sb.Append(Environment.NewLine)
@@ -312,6 +312,15 @@ Partial Public Class SPIComConfig
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Whether the TCP element has an extended protection policy, for UpdateBinding's log. In a method
+    ''' of its own because Mono's TcpTransportBindingElement lacks the property: there only this
+    ''' call fails (while the log is active), not the whole of UpdateBinding.
+    ''' </summary>
+    Private Shared Function ExtendedProtectionPresent(ByVal Tcp As TcpTransportBindingElement) As Boolean
+        Return Tcp.ExtendedProtectionPolicy IsNot Nothing
+    End Function
 
 #End Region
 

@@ -57,7 +57,6 @@ Public Class NetAdapterConfig
                 If value.HasValue Then NewFlags = NewFlags Or If(value.Value, NetAdapter_Flags.Selected, NetAdapter_Flags.DoNotSelect)
                 If NewFlags = Flags Then Return
                 m_NetAdapterRow.Flags = NewFlags
-                m_NetAdapterRow.AlterDate = Date.UtcNow
             End Using
             OnPropertyChanged("IsSelected")
         End Set

@@ -47,10 +47,10 @@ namespace SPIDBLib
         }
 
         // Gives every DateTime value the kind Utc: local times are converted, unspecified ones are
-        // taken as UTC already (the code stores DateTime.UtcNow). DateTime columns get the mode Utc
-        // where the column allows it (one that has never held data). Rows that were unchanged stay
-        // unchanged. Note: in the default mode UnspecifiedLocal, Mono stores every value with the
-        // kind Unspecified, so there the kind only sticks in columns whose mode could be set.
+        // taken as UTC already (the code stores DateTime.UtcNow). The columns' DateTimeMode stays as
+        // it is, so copies keep the schema of the dataset they came from and merge back into it.
+        // Rows that were unchanged stay unchanged. (In the default mode UnspecifiedLocal, Mono keeps
+        // the kind Unspecified.)
         public static void ForceAllUTCTimes(DataSet ds)
         {
             if (ds == null) return;
@@ -60,10 +60,6 @@ namespace SPIDBLib
                 foreach (DataColumn col in table.Columns)
                 {
                     if (col.DataType != typeof(DateTime) || col.Expression.Length > 0) continue;
-                    if (col.DateTimeMode != DataSetDateTime.Utc)
-                    {
-                        try { col.DateTimeMode = DataSetDateTime.Utc; } catch (InvalidOperationException) { }
-                    }
                     cols.Add(col);
                 }
                 if (cols.Count == 0) continue;
