@@ -153,17 +153,17 @@ Public Class JobsPart1Tests
         Dim Exported = Config.CloneDBtoXML("R1", "R2", New HashSet(Of String) From {"SERVER1"})
         Assert.True(SignatureHolds(Exported))
         Assert.False(SignatureHolds(Exported.Replace("SERVER1", "SERVER3")))
-        Dim db = Read(Exported)
+        Dim db = ReadExport(Exported)
         Assert.Equal({"SERVER1"}, db.ServiceConfigs.Select(Function(s) s.ComputerName).ToArray)
         Assert.Equal("R1", db.SourceDatabases(0).Reg1)
 
         Dim Remote = Config.FindOrCreateServiceConfig("REMOTE1", "", AgentConfig_Flags.RunService, BindingTypes.NetTcp, EncryptionTypes.None)
         Dim ServerExport = Remote.BuildConnectionDataSet()
         Assert.True(SignatureHolds(ServerExport))
-        Assert.Equal({"REMOTE1"}, Read(ServerExport).ServiceConfigs.Select(Function(s) s.ComputerName).ToArray)
+        Assert.Equal({"REMOTE1"}, ReadExport(ServerExport).ServiceConfigs.Select(Function(s) s.ComputerName).ToArray)
         Dim ComputerExport = Config.FindOrCreateComputerConfig("REMOTE1").BuildConnectionDataSet()
         Assert.True(SignatureHolds(ComputerExport))
-        Assert.Contains("REMOTE1", Read(ComputerExport).ServiceConfigs.Select(Function(s) s.ComputerName))
+        Assert.Contains("REMOTE1", ReadExport(ComputerExport).ServiceConfigs.Select(Function(s) s.ComputerName))
 
         Dim Copy = Config.CloneConfigDataset()
         Assert.Equal("", Copy.SourceDatabases(0).PublicKey)
@@ -171,14 +171,6 @@ Public Class JobsPart1Tests
         Copy.ServiceConfigs.First().ComputerName = "CHANGED"
         Assert.DoesNotContain("CHANGED", Config.ServiceConfigList().Select(Function(s) s.ComputerName))
     End Sub
-
-    Private Shared Function Read(Xml As String) As DBAgentConfig
-        Dim db As New DBAgentConfig
-        db.EnforceConstraints = False
-        db.ReadXml(New StringReader(Xml))
-        db.EnforceConstraints = True
-        Return db
-    End Function
 
     ''' <summary>Checks the export's signature against the public key it carries.</summary>
     Private Shared Function SignatureHolds(Xml As String) As Boolean

@@ -23,14 +23,6 @@ Public Class JobsPart2Tests
         Return Source.CloneDBtoXML("REG1", "REG2", Names)
     End Function
 
-    ''' <summary>An export read as the importer reads it.</summary>
-    Private Shared Function ReadExport(Xml As String) As DBAgentConfig
-        Dim db As New DBAgentConfig With {.EnforceConstraints = False}
-        db.ReadXml(New StringReader(Xml))
-        db.EnforceConstraints = True
-        Return db
-    End Function
-
     Private Shared Function Local(Config As SPIComConfig) As ServiceConfig
         Return Config.FindOrCreateServiceConfig(LocalName, "", AgentConfig_Flags.RunService, BindingTypes.NetTcp, EncryptionTypes.None)
     End Function

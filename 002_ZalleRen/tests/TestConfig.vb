@@ -27,9 +27,13 @@ Friend Module TestConfig
 
     ''' <summary>The configuration file as written, read into a DBAgentConfig of its own.</summary>
     Friend Function ReadFile(Folder As String) As DBAgentConfig
-        Dim db As New DBAgentConfig
-        db.EnforceConstraints = False
-        db.ReadXml(ConfigFile(Folder))
+        Return ReadExport(File.ReadAllText(ConfigFile(Folder)))
+    End Function
+
+    ''' <summary>A configuration's XML (a file or an export), read as the importer reads it.</summary>
+    Friend Function ReadExport(Xml As String) As DBAgentConfig
+        Dim db As New DBAgentConfig With {.EnforceConstraints = False}
+        db.ReadXml(New StringReader(Xml))
         db.EnforceConstraints = True
         Return db
     End Function
