@@ -7,22 +7,10 @@ Partial Public Class DBAgentConfig
     ''' </summary>
     Partial Public Class AgentConnectionsRow
 
-        Private ReadOnly Property SourceServiceConfig As ServiceConfigsRow
-            Get
-                Return CType(Me.GetParentRow(Me.Table.ParentRelations("FK_ServiceConfigs_AgentConnections")), ServiceConfigsRow)
-            End Get
-        End Property
-
-        Private ReadOnly Property RouteAgentConfig As AgentConfigsRow
-            Get
-                Return CType(Me.GetParentRow(Me.Table.ParentRelations("FK_AgentConfigs_AgentConnections1")), AgentConfigsRow)
-            End Get
-        End Property
-
         ''' <summary>The computer the connection starts from; Nothing when its service config is absent.</summary>
         Public ReadOnly Property SourceComputer As String
             Get
-                Dim s As ServiceConfigsRow = SourceServiceConfig
+                Dim s As ServiceConfigsRow = ServiceConfigsRowByFK_ServiceConfigs_AgentConnections
                 If s Is Nothing Then Return Nothing
                 Return s.ComputerName
             End Get
@@ -49,21 +37,21 @@ Partial Public Class DBAgentConfig
         ''' <summary>Binding, encryption and port of the destination agent; 0 when that agent is absent.</summary>
         Public ReadOnly Property DestBindingType As Integer
             Get
-                Dim a As AgentConfigsRow = RouteAgentConfig
+                Dim a As AgentConfigsRow = Me.AgentConfigsRow
                 Return If(a Is Nothing, 0, a.BindingType)
             End Get
         End Property
 
         Public ReadOnly Property DestEncryptionType As Integer
             Get
-                Dim a As AgentConfigsRow = RouteAgentConfig
+                Dim a As AgentConfigsRow = Me.AgentConfigsRow
                 Return If(a Is Nothing, 0, a.EncryptionType)
             End Get
         End Property
 
         Public ReadOnly Property DestPortNumber As Integer
             Get
-                Dim a As AgentConfigsRow = RouteAgentConfig
+                Dim a As AgentConfigsRow = Me.AgentConfigsRow
                 Return If(a Is Nothing, 0, a.PortNumber)
             End Get
         End Property
