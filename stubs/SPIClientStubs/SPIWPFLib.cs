@@ -21,15 +21,12 @@ namespace SPIWPFLib
 
         /// <param name="Spi">The program's SPIBase (trace and program name).</param>
         /// <param name="App">The WPF application whose dispatcher shows the boxes.</param>
-        /// <param name="ThemeName">The theme; empty for the default (system colours).</param>
+        /// <param name="ThemeName">The theme; this stand-in always uses the system colours.</param>
         public WPFTheme(SPIBase Spi, Application App, string ThemeName)
         {
             _Spi = Spi;
             _Application = App;
-            this.ThemeName = ThemeName ?? "";
         }
-
-        public string ThemeName { get; }
 
         /// <summary>Records the error in the trace and shows it to the user (on the UI thread).</summary>
         public void DebugNotify(Exception ex, Window Owner)

@@ -335,7 +335,6 @@ namespace SPIStdBaseLib
             public int DetailLevel { get; set; }
             public string LogFileNamePrefix { get; set; } = "";
             public bool StartFileNameWithDate { get; set; } = true;
-            public string LogFilePath { get; private set; } = "";
 
             // Folder of the trace file; empty means the temp folder. A running log moves at once.
             public string LogFolder
@@ -369,7 +368,6 @@ namespace SPIStdBaseLib
                         string path = Path.Combine(folder, file);
                         var fs = new FileStream(path, append ? FileMode.Append : FileMode.Create, FileAccess.Write, FileShare.ReadWrite);
                         _Writer = new StreamWriter(fs, new UTF8Encoding(false)) { AutoFlush = true };
-                        LogFilePath = path;
                     }
                     catch (Exception ex)
                     {
@@ -570,7 +568,6 @@ namespace SPIStdBaseLib
         public LockRecursionPolicy RecursionPolicy { get; }
         public bool TraceReadLocks { get; set; }
         public bool TraceWriteLocks { get; set; }
-        public bool IsHeldByCurrentThread => Monitor.IsEntered(Sync);
     }
 
     // Holds a lock of an SPIReaderWriterLockSlim until disposed.
