@@ -2,11 +2,15 @@
 // scheduler network (ComServiceSet with one ComServiceItem per server). The scheduler network is a
 // server that is not rebuilt here, so this set answers from the communications configuration
 // (ZalleRen's SPIComConfig): its items are the configured servers, discovery finds the servers of
-// the shared configuration, and a status subscription cannot reach a scheduler and fails.
-// Only the members the tray client calls.
+// the shared configuration, and a scheduler's status is the StatusPackage kept in the file
+// <ComputerName>.status.xml beside the configuration (as DataContractSerializer writes it), sent
+// on subscribing and whenever that file changes. Only the members the tray client calls.
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
+using System.Runtime.Serialization;
+using System.Xml;
 using SPIFileIOShared;
 using SPIStdBaseLib;
 using SPIStdBaseWLib;
@@ -56,13 +60,13 @@ namespace SPIComServiceSetLib
         /// <summary>The connection to a server ended (its server left the configuration).</summary>
         public event ConnectionLostEventHandler ConnectionLost;
 
-#pragma warning disable CS0067, CS0414 // raised only by a reachable scheduler network
+#pragma warning disable CS0067 // raised only by a reachable scheduler network
         /// <summary>A lost connection came back. The configuration alone never brings one back, so this stand-in does not raise it.</summary>
         public event ConnectionRecoveredEventHandler ConnectionRecovered;
+#pragma warning restore CS0067
 
-        /// <summary>Status packages from a scheduler. No scheduler can be reached here, so this stand-in does not raise it.</summary>
+        /// <summary>Status packages from a subscribed scheduler: its status file, on subscribing and when the file changes.</summary>
         public event StatusPackagesEventHandler StatusPackagesEvent;
-#pragma warning restore CS0067, CS0414
 
         /// <summary>The configuration the set answers from.</summary>
         public SPIComConfig clsSPIComConfig
@@ -278,6 +282,12 @@ namespace SPIComServiceSetLib
             ConnectionEstablished?.Invoke(item);
         }
 
+        internal void OnStatusPackage(StatusPackage package, Guid comServiceId)
+        {
+            if (_Disposed) return;
+            StatusPackagesEvent?.Invoke(new[] { package }, comServiceId);
+        }
+
         private void OnConnectionLost(ComServiceItem item, SPIException reason)
         {
             if (_Disposed) return;
@@ -323,6 +333,8 @@ namespace SPIComServiceSetLib
         private readonly ComServiceSet _Set;
         private readonly string _AccessName;
         private volatile bool _StatusConnected;
+        private readonly object _Sync = new object();
+        private FileSystemWatcher _StatusWatcher;
 
         internal ComServiceItem(ComServiceSet set, string computerName, string accessName, bool autoDiscovered, ComputerConfig computerConfig)
         {
@@ -367,9 +379,9 @@ namespace SPIComServiceSetLib
         }
 
         /// <summary>
-        /// Subscribes to the status of the server's scheduler. The scheduler network is not
-        /// available to this stand-in, so this always throws an SPIException and StatusConnected
-        /// stays false.
+        /// Subscribes to the status of the server's scheduler: StatusConnected becomes true, the
+        /// status file is sent and then watched. A server without a scheduler throws an
+        /// SPIException and StatusConnected stays false.
         /// </summary>
         public void StatusSubscribe(SubscribeRequest Request)
         {
@@ -381,10 +393,26 @@ namespace SPIComServiceSetLib
             try
             {
                 ComServiceSet.Log(Request.ToString());
-                _StatusConnected = false;
-                throw new SPIException(SPIBaseSource.cSPI, this, 0,
-                    string.Format("The scheduler network is not available: the scheduler on {0} cannot be reached to subscribe to its status.", DisplayName()),
-                    SPIBase.EventSeverity.Error, SPIBase.EventCategory.GENERIC);
+                if (!HasScheduler)
+                {
+                    _StatusConnected = false;
+                    throw new SPIException(SPIBaseSource.cSPI, this, 0,
+                        string.Format("{0} has no scheduler: there is no status to subscribe to.", DisplayName()),
+                        SPIBase.EventSeverity.Error, SPIBase.EventCategory.GENERIC);
+                }
+                string path = Path.Combine(Path.GetDirectoryName(_Set.clsSPIComConfig.ConfigPath), ComServerName + ".status.xml");
+                lock (_Sync)
+                {
+                    if (_StatusWatcher == null)
+                    {
+                        _StatusWatcher = new FileSystemWatcher(Path.GetDirectoryName(path), Path.GetFileName(path));
+                        _StatusWatcher.Changed += (sender, e) => SendStatus(path);
+                        _StatusWatcher.Renamed += (sender, e) => SendStatus(path);
+                        _StatusWatcher.EnableRaisingEvents = true;
+                    }
+                }
+                _StatusConnected = true;
+                SendStatus(path);
             }
             finally
             {
@@ -392,9 +420,37 @@ namespace SPIComServiceSetLib
             }
         }
 
+        // Reads the status file and raises it as a package; no file, or one that cannot be read, sends nothing.
+        private void SendStatus(string path)
+        {
+            if (!_StatusConnected || !File.Exists(path))
+            {
+                return;
+            }
+            StatusPackage package;
+            try
+            {
+                using (FileStream stream = File.OpenRead(path))
+                {
+                    package = (StatusPackage)new DataContractSerializer(typeof(StatusPackage)).ReadObject(stream);
+                }
+            }
+            catch (Exception ex) when (ex is IOException || ex is UnauthorizedAccessException || ex is SerializationException || ex is XmlException)
+            {
+                ComServiceSet.Log(string.Format("The status of {0} cannot be read from {1}: {2}", DisplayName(), path, ex.Message));
+                return;
+            }
+            _Set.OnStatusPackage(package, ComServiceId);
+        }
+
         internal void Close()
         {
             _StatusConnected = false;
+            lock (_Sync)
+            {
+                _StatusWatcher?.Dispose();
+                _StatusWatcher = null;
+            }
         }
 
         public override string ToString()
