@@ -991,11 +991,12 @@ namespace SyncLockStatus
                             Msg += ", Provider=" + szProvider.ToString();
                         }
                     }
-                    // With no network at all, the list falls back to the current user alone and
-                    // the method returns false without raising an error.
+                    // With no network at all, the list falls back to the current user alone
+                    // without raising an error, and the method returns true if that changed it.
                     if (Result == 1222)     // ERROR_NO_NETWORK
                     {
                         // This is what we get if there are no network connections at all! It doesnt really need reporting.
+                        ValueReturned = m_ConnectionsUsers != UserIdUppercase;
                         m_ConnectionsUsers = UserIdUppercase;
                     }
                     else
@@ -1160,7 +1161,7 @@ namespace SyncLockStatus
                         // subscribe to the service
                         SubscribeRequest SubscribeData = new SubscribeRequest();
                         SubscribeData.DBGuid = Guid.Empty;  // all dbs
-                        SubscribeData.DetailsNeeded = SubscribeRequest.StatusDetailFlags.LockStatuses;   // Only things we actually want!
+                        SubscribeData.DetailsNeeded = SubscribeRequest.StatusDetailFlags.LockStatuses | SubscribeRequest.StatusDetailFlags.NotifyMessages;   // Only things we actually want!
                         SubscribeData.JobId = Guid.Empty;  // all jobs
                         SubscribeData.RequestorGroups = "";   // this is returned to the caller, in their subscribe request, not by the subscription or subsequent calls
 

@@ -440,6 +440,7 @@ namespace SyncLockStatus
         // Switch to lock tab and show the window
         tabLocks.IsSelected = true;
         this.Visibility = Visibility.Visible;
+        this.WindowState = WindowState.Normal;
         this.Activate();
       }
       catch (Exception ex)
@@ -469,6 +470,7 @@ namespace SyncLockStatus
         // Show the options tab
         tabOptions.IsSelected = true;
         this.Visibility = Visibility.Visible;
+        this.WindowState = WindowState.Normal;
         this.Activate();
       }
       catch (Exception ex)
@@ -574,6 +576,7 @@ namespace SyncLockStatus
         // Switch to lock tab and show the window
         tabLocks.IsSelected = true;
         this.Visibility = Visibility.Visible;
+        this.WindowState = WindowState.Normal;
         this.Activate();
       }
       catch (Exception ex)
