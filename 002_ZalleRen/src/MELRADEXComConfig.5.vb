@@ -191,7 +191,10 @@ Partial Public Class SPIComConfig
                     File.Delete(ConfigPath)
                 End If
                 ' Both in-memory copies are emptied along with the file, so nothing from the
-                ' deleted store stays in use.
+                ' deleted store stays in use. Each ServiceConfig is disposed, as on removal.
+                For Each SC In s_ServiceConfigs.Values.ToList
+                    SC.Dispose()
+                Next
                 s_ServiceConfigs.Clear()
                 s_DBConfig.Clear()
             End Using

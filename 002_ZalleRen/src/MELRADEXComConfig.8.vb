@@ -195,8 +195,8 @@ Partial Public Class SPIComConfig
             'Finished with loop ServiceConfig
 
             Dim NewServiceConfigs As New HashSet(Of Guid)
-            ' Filled by MergeExistingServiceConfig. Outbound connections are merged only when it
-            ' holds at least one entry.
+            ' Filled by MergeExistingServiceConfig. Outbound connections are merged when it holds
+            ' at least one entry or a new ServiceConfig brought some.
             Dim FindNewComputers As New List(Of ServiceConfig)
             ' Outbound connections for newly added ServiceConfigs are collected here. They are not
             ' inserted inside the loop, because their endpoints may belong to ServiceConfigs
@@ -372,9 +372,10 @@ Partial Public Class SPIComConfig
             Next
 
             'Now (after merging ServiceConfig deletes and adds) delete and re-add all the Outbound Connections for the new servers.
-            If FindNewComputers.Count = 0 Then Exit Try
-            ' Reached only when FindNewComputers is not empty. Otherwise Exit Try skips this
-            ' merge, the AgentsUpdated assignment below and the ServiceConfigs commit.
+            If FindNewComputers.Count = 0 AndAlso NewOutboundConnections.Count = 0 Then Exit Try
+            ' Reached when an existing ServiceConfig was merged or a new one brought outbound
+            ' connections. Otherwise Exit Try skips this merge, the AgentsUpdated assignment
+            ' below and the ServiceConfigs commit.
             MergeOutboundConnections(DBUpdates, LocalServiceConfig, OldLocalServiceConfigId, FindNewComputers, OldToNewServiceConfigId, NewOutboundConnections)
             AgentsUpdated = True
 

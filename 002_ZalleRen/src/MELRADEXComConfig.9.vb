@@ -149,61 +149,64 @@ Partial Public Class SPIComConfig
     Public ReadOnly Property ListenAdapterList() As List(Of NetAdapterConfig)
         Get
             ' The list is built once and cached. Later flag or selection changes are not
-            ' reflected here, but the log below is written on every Get.
-            If _ListenAdapterList Is Nothing Then
-                Dim AllAdp As ObservableCollection(Of NetAdapterConfig) = Me.AllAdapters
-                _ListenAdapterList = New List(Of NetAdapterConfig)
-                For Each au In AllAdp
-                    Dim au1 As NetAdapterConfig = au
-                    ' First pass: a type row with FilterItem set and DoNotSelect clear adds
-                    ' every plain adapter of the same type. A plain adapter has neither flag.
-                    If (au1.Flags And NetAdapterConfig.NetAdapter_Flags.FilterItem) <> 0 AndAlso
-                                        (au1.Flags And NetAdapterConfig.NetAdapter_Flags.DoNotSelect) = 0 Then
-                        For Each au2 In AllAdp
-                            Dim au21 As NetAdapterConfig = au2
-                            If au21.NetworkInterfaceType = au1.NetworkInterfaceType AndAlso
-                                                (au21.Flags And (NetAdapterConfig.NetAdapter_Flags.FilterItem Or NetAdapterConfig.NetAdapter_Flags.DoNotSelect)) = Nothing Then
-                                _ListenAdapterList.Add(au2)
-                            End If
-                            au21 = Nothing
-                        Next au2
-                    End If
-                Next au
-                ' Second pass: each plain adapter is added unless it has no IsSelected value
-                ' and a type row with both FilterItem and DoNotSelect exists for its type.
-                For Each au In AllAdp
-                    Dim au1 As NetAdapterConfig = au
-                    If (au1.Flags And (NetAdapterConfig.NetAdapter_Flags.FilterItem Or NetAdapterConfig.NetAdapter_Flags.DoNotSelect)) = Nothing Then
-                        Dim AnyFiltered As Boolean = False
-                        If Not au.IsSelected.HasValue Then
+            ' reflected here, but the log below is written on every Get. The lock, as in
+            ' AllAdapters, keeps a second thread from reading the list while it is built.
+            Using SPIReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
+                If _ListenAdapterList Is Nothing Then
+                    Dim AllAdp As ObservableCollection(Of NetAdapterConfig) = Me.AllAdapters
+                    _ListenAdapterList = New List(Of NetAdapterConfig)
+                    For Each au In AllAdp
+                        Dim au1 As NetAdapterConfig = au
+                        ' First pass: a type row with FilterItem set and DoNotSelect clear adds
+                        ' every plain adapter of the same type. A plain adapter has neither flag.
+                        If (au1.Flags And NetAdapterConfig.NetAdapter_Flags.FilterItem) <> 0 AndAlso
+                                            (au1.Flags And NetAdapterConfig.NetAdapter_Flags.DoNotSelect) = 0 Then
                             For Each au2 In AllAdp
-                                If au2.NetworkInterfaceType = au.NetworkInterfaceType AndAlso
-                                                (au2.Flags And NetAdapterConfig.NetAdapter_Flags.FilterItem) <> 0 AndAlso
-                                                (au2.Flags And NetAdapterConfig.NetAdapter_Flags.DoNotSelect) <> 0 Then
-                                    AnyFiltered = True
-                                    Exit For
+                                Dim au21 As NetAdapterConfig = au2
+                                If au21.NetworkInterfaceType = au1.NetworkInterfaceType AndAlso
+                                                    (au21.Flags And (NetAdapterConfig.NetAdapter_Flags.FilterItem Or NetAdapterConfig.NetAdapter_Flags.DoNotSelect)) = Nothing Then
+                                    _ListenAdapterList.Add(au2)
                                 End If
+                                au21 = Nothing
                             Next au2
                         End If
-                        ' Contains stops an adapter added by the first pass from being added
-                        ' twice. An adapter with an IsSelected value is always added here,
-                        ' whatever its type row says.
-                        If AnyFiltered = False AndAlso _ListenAdapterList.Contains(au) = False Then
-                            _ListenAdapterList.Add(au)
+                    Next au
+                    ' Second pass: each plain adapter is added unless it has no IsSelected value
+                    ' and a type row with both FilterItem and DoNotSelect exists for its type.
+                    For Each au In AllAdp
+                        Dim au1 As NetAdapterConfig = au
+                        If (au1.Flags And (NetAdapterConfig.NetAdapter_Flags.FilterItem Or NetAdapterConfig.NetAdapter_Flags.DoNotSelect)) = Nothing Then
+                            Dim AnyFiltered As Boolean = False
+                            If Not au.IsSelected.HasValue Then
+                                For Each au2 In AllAdp
+                                    If au2.NetworkInterfaceType = au.NetworkInterfaceType AndAlso
+                                                    (au2.Flags And NetAdapterConfig.NetAdapter_Flags.FilterItem) <> 0 AndAlso
+                                                    (au2.Flags And NetAdapterConfig.NetAdapter_Flags.DoNotSelect) <> 0 Then
+                                        AnyFiltered = True
+                                        Exit For
+                                    End If
+                                Next au2
+                            End If
+                            ' Contains stops an adapter added by the first pass from being added
+                            ' twice. An adapter with an IsSelected value is always added here,
+                            ' whatever its type row says.
+                            If AnyFiltered = False AndAlso _ListenAdapterList.Contains(au) = False Then
+                                _ListenAdapterList.Add(au)
+                            End If
                         End If
-                    End If
-                Next au
-            End If
-            If cSPI.cSPILog.LogIsActive Then
-                Dim msg As New StringBuilder(8000)
-                msg.AppendLine("ListenAdapterList: ")
-                For Each a As NetAdapterConfig In _ListenAdapterList
-                    msg.AppendLine(a.ToString)
-                Next
-                cSPI.cSPILog.InsertMsg(msg.ToString, True, True)
-                msg = Nothing
-            End If
-            Return _ListenAdapterList
+                    Next au
+                End If
+                If cSPI.cSPILog.LogIsActive Then
+                    Dim msg As New StringBuilder(8000)
+                    msg.AppendLine("ListenAdapterList: ")
+                    For Each a As NetAdapterConfig In _ListenAdapterList
+                        msg.AppendLine(a.ToString)
+                    Next
+                    cSPI.cSPILog.InsertMsg(msg.ToString, True, True)
+                    msg = Nothing
+                End If
+                Return _ListenAdapterList
+            End Using
         End Get
     End Property
 

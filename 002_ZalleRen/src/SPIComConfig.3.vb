@@ -52,11 +52,11 @@ Partial Public Class SPIComConfig
                 '********* DO NOT Update Flags except for the VersionUpdateSuccess and VersionUpdateDisabled flags for our server name.
                 If UpdateServiceConfigRow.ComputerName.ToUpperInvariant = MachineName.LocalMachine.ComputerNameUpper Then
                     Const _Mask = MFTEnums.Server_ServiceConfigsFlags.VersionUpdateDisabled Or MFTEnums.Server_ServiceConfigsFlags.VersionUpdateSuccess
-                    ' Keep the local VersionUpdateDisabled and VersionUpdateSuccess bits and take
-                    ' every other bit from the update. For example, if the local row has
-                    ' VersionUpdateSuccess set and the update row does not, the bit stays set,
-                    ' while a bit outside the mask that the update clears is cleared here.
-                    .Flags = (.Flags And _Mask) Or (UpdateServiceConfigRow.Flags And (Not _Mask))
+                    ' Take the VersionUpdateDisabled and VersionUpdateSuccess bits from the update
+                    ' and keep every other local bit. For example, if the local row has
+                    ' VersionUpdateSuccess set and the update row does not, the bit is cleared,
+                    ' while a bit outside the mask that the update clears stays as it was here.
+                    .Flags = (.Flags And (Not _Mask)) Or (UpdateServiceConfigRow.Flags And _Mask)
                 Else
                     .Flags = UpdateServiceConfigRow.Flags 'Required for ServiceConfig to actvate it.
                 End If

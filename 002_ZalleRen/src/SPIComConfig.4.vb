@@ -49,8 +49,10 @@ Partial Public Class SPIComConfig
             ' In the new config DB, do not delete or modify the service records of other databases.
             ' s.DBGuid Is Nothing is valid if we have a new DB, no SetConfigGuid has issued and Delete DB is called.
             Dim lOtherServiceConfigs As List(Of DBAgentConfig.ServiceConfigsRow) = (From s As DBAgentConfig.ServiceConfigsRow In clsDBConfigLocal.ServiceConfigs Where s.DBGUID <> Guid.Empty Select s).ToList()
-            ' Clearing DBGUID makes these cloned rows count as records of the loaded database, so
-            ' they match the empty-GUID filters used after the merge.
+            ' CloneDBForServers has already dropped every other database with its rows (the
+            ' delete cascades), so these are ForDBGuid's. Clearing DBGUID makes these cloned rows
+            ' count as records of the loaded database, so they match the empty-GUID filters used
+            ' after the merge.
             For Each s As DBAgentConfig.ServiceConfigsRow In lOtherServiceConfigs
                 s.DBGUID = Guid.Empty
             Next
@@ -134,8 +136,8 @@ Partial Public Class SPIComConfig
                         ' For the Hub product category, only rows with flag 128 set are included.
                         If (cSPI.ProductCategory <> SPIStdBaseLib.SPIBase.ProductCategories.Hub) OrElse ((s.Flags And 128) <> 0) Then
                             ' Configs are cached per upper-cased computer name. A second matching
-                            ' row for the same computer returns the cached object, so it appears
-                            ' twice in the list.
+                            ' row for the same computer returns the cached object, which is listed
+                            ' only once.
                             If (Not s_ServiceConfigs.TryGetValue(strComputerNameUpper, clsCfg)) Then
                                 clsCfg = New ServiceConfig(s, Me)
                                 s_ServiceConfigs.Add(strComputerNameUpper, clsCfg)
@@ -143,7 +145,7 @@ Partial Public Class SPIComConfig
                                 clsCfg.LoadOutboundConnections()
                                 If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(clsCfg.ToString, True)
                             End If
-                            l.Add(clsCfg)
+                            If Not l.Contains(clsCfg) Then l.Add(clsCfg)
                         End If
                     End If
                 Next
@@ -181,9 +183,9 @@ Partial Public Class SPIComConfig
         Try
             lEnterExitId = cSPI.SPIEnter("SPIComConfig.ComputerAlreadyDefined")
             Using lw As SPIStdBaseLib.SPIReaderWriterWait = SPIStdBaseLib.SPIReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
-                ' Unlike the other lookups, the names are compared as given, without upper-casing.
+                ' As in the other lookups, the names are compared upper-cased.
                 ' If no row matches, FirstOrDefault yields False.
-                res = (From s As DBAgentConfig.ServiceConfigsRow In s_DBConfig.ServiceConfigs Where s.ComputerName = NewComputerName Select True).FirstOrDefault()
+                res = (From s As DBAgentConfig.ServiceConfigsRow In s_DBConfig.ServiceConfigs Where s.ComputerName.ToUpperInvariant = NewComputerName.ToUpperInvariant Select True).FirstOrDefault()
             End Using
             Exit Try
         Catch ex As Exception
@@ -238,10 +240,10 @@ Partial Public Class SPIComConfig
         If (Len(SendersIPAddress) = 0) Then Exit Sub ' Programs administered outside SPI may not have senders.
         MachineName = MachineName.ToUpperInvariant
         ' This may create a service config for MachineName as a side effect. Its senders are
-        ' matched by exact string equality.
+        ' matched by string equality once the spaces around each are trimmed.
         Dim ServerSenders As String() = FindOrCreateServiceConfig(MachineName, "", CType(32, SPIStdEnumLib.MFTEnums.AgentConfig_Flags), CType(2, SPIStdEnumLib.MFTEnums.BindingTypes), CType(0, SPIStdEnumLib.MFTEnums.EncryptionTypes), 0, CType(0, SPIStdEnumLib.MFTEnums.Server_ServiceConfigsFlags)).SendIPAddresses
         For Each s As String In ServerSenders
-            If (SendersIPAddress = s) Then Exit Sub
+            If (SendersIPAddress = s.Trim) Then Exit Sub
         Next
         ' fix in the program config mask
         Dim strInboundMachineName As String = SPIStdBaseWLib.MachineName.LocalMachine.ComputerNameUpper
@@ -257,10 +259,9 @@ Partial Public Class SPIComConfig
             ' A server with no senders configured and no routed connections accepts any client.
             If (ServerSenders.Count() = 0 AndAlso lSendersFromConnections.Count = 0) Then Exit Sub ' Tcp socket servers without defined senders allow any client, for backward compat
             For Each strSenders As String In lSendersFromConnections
-                ' Parts are not trimmed, so in "a, b" the second address carries a leading space
-                ' and never matches.
+                ' Parts are trimmed, so in "a, b" the second address matches as "b".
                 For Each strIP As String In strSenders.Split(","c)
-                    If (strIP = SendersIPAddress) Then Exit Sub
+                    If (strIP.Trim = SendersIPAddress) Then Exit Sub
                 Next
             Next
         End Using

@@ -53,12 +53,14 @@ Partial Public Class SPIComConfig
 
     ''' <summary>
     ''' Coerces null values in the non-key columns of db to usable defaults, so that rows read from
-    ''' an older or hand-made file can be read through the typed columns.
+    ''' an older or hand-made file can be read through the typed columns. A service config that
+    ''' names no database belongs to the local one (Guid.Empty), where db holds that database.
     ''' </summary>
     Friend Sub ValidateConfigDB(ByVal db As DBAgentConfig)
         For Each t As DataTable In db.Tables
             For Each r As DataRow In t.Rows
                 If r.RowState = DataRowState.Deleted Then Continue For
+                If t Is db.ServiceConfigs AndAlso r.IsNull(db.ServiceConfigs.DBGUIDColumn) AndAlso db.SourceDatabases.FindByDBGUID(Guid.Empty) IsNot Nothing Then r(db.ServiceConfigs.DBGUIDColumn) = Guid.Empty
                 For Each c As DataColumn In t.Columns
                     If Not r.IsNull(c) OrElse c.DataType Is GetType(Guid) OrElse t.PrimaryKey.Contains(c) Then Continue For
                     If c.DefaultValue IsNot DBNull.Value Then

@@ -84,7 +84,7 @@ Try
                 cSPI.ProductCategory = ProductCategories.SPI_Analyzer Then
             ' Local servers that do NOT have an analyzer (or collector) set are not replicated, so
             ' send a signal to each analyzer to "clean up" and remove these servers
-            Dim noPA = (From s In retDB.ServiceConfigs Where s.DBGUID = Guid.Empty OrElse (s.Flags And ServiceConfigFlags.NoPerformanceAnalysis) <> ServiceConfigFlags.None Select s.ComputerName.ToUpperInvariant).ToList
+            Dim noPA = (From s In retDB.ServiceConfigs Where s.DBGUID = Guid.Empty AndAlso (s.Flags And ServiceConfigFlags.NoPerformanceAnalysis) <> ServiceConfigFlags.None Select s.ComputerName.ToUpperInvariant).ToList
             If noPA.Count > 0 Then
                 servers.AddRange(noPA)
             End If

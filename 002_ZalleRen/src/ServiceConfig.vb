@@ -864,9 +864,12 @@ Public Class ServiceConfig
         OnPropertyChanged("TraceClientIO")
 
         Using SPIReaderWriterWait.CreateReadLock(clsSPIComConfig.s_LockDBAndConfig)
-            For Each ListenConfig In ListenPorts
-                ListenConfig.AllPropertiesChanged()
-            Next
+            ' ListenPorts stays Nothing on a computer that does not listen here, and after Dispose.
+            If ListenPorts IsNot Nothing Then
+                For Each ListenConfig In ListenPorts
+                    ListenConfig.AllPropertiesChanged()
+                Next
+            End If
             For Each destConfig In DestinationConfigs
                 destConfig.AllPropertiesChanged()
             Next
@@ -883,12 +886,13 @@ Public Class ServiceConfig
             FuncEnter = cSPI.SPIEnter(ModuleName & ".BuildDestinationConfigs CreateDefault=" & CreateDefault)
             ' For this server program, a machine whose client creates the connection and which
             ' has no listen ports gets no outbound connections. The method leaves before
-            ' taking the lock.
+            ' taking the lock, and clears CreateDefault so the Finally block adds no defaults.
             If cSPI.ProductCategory = ProductCategories.ConnectUltra AndAlso
                     cSPI.SPIProgramId = SPIProgramIds.ConnectUltra_server AndAlso
                     (Flags And Server_ServiceConfigsFlags.ClientCreatesConnection) <> 0 AndAlso
                     ListenPorts Is Nothing Then
                 If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg("No outbound connection will be created for a machine configured with ClientCreatesConnection. ", True, True)
+                CreateDefault = False
                 Return
             End If
 

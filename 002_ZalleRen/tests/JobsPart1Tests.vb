@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Security.Cryptography
 Imports System.Security.Cryptography.Xml
+Imports System.Text.RegularExpressions
 Imports System.Xml
 Imports Microsoft.Win32
 Imports Xunit
@@ -73,12 +74,28 @@ Public Class JobsPart1Tests
         Assert.Equal(2, Config.CloneConfigDataset().AgentConfigs.Where(Function(a) a.ServiceConfigId = Server.ServiceConfigId).Count)
         Assert.Single(Config.ServiceConfigList().Where(Function(s) s.ComputerNameUpper = "SERVER1"))
         Assert.True(Config.ComputerAlreadyDefined("server1"))
+        Assert.True(Config.ComputerAlreadyDefined("SERVER1"))
         Assert.False(Config.ComputerAlreadyDefined("server9"))
         Assert.True(Config.HasConnectionsDefined)
 
         Dim Bare = Config.FindOrCreateServiceConfig2("server2", False, "", AgentConfig_Flags.RunService, BindingTypes.NetTcp, EncryptionTypes.None, 0, Server_ServiceConfigsFlags.None)
         Assert.Empty(Config.CloneConfigDataset().AgentConfigs.Where(Function(a) a.ServiceConfigId = Bare.ServiceConfigId))
         Assert.Same(Config.FindOrCreateComputerConfig("Server1"), Config.FindOrCreateComputerConfig("SERVER1"))
+    End Sub
+
+    <Fact>
+    Public Sub ServerProgramGivesAClientConnectingMachineNoDefaultAgents()
+        Dim Folder = NewFolder()
+        cSPI = New SPIBase("ZalleRen.Tests", SPIBase.ProductIds.ConnectUltra, "", "", False, SPIBase.SPIProgramIds.ConnectUltra_server)
+        Dim Config As New SPIComConfig(cSPI, SPIBase.ProductIds.ConnectUltra)
+        Config.InitServiceConfig(ConfigFile(Folder))
+        Dim Server = Config.FindOrCreateServiceConfig("SERVER1", "", AgentConfig_Flags.RunService, BindingTypes.NetTcp, EncryptionTypes.None)
+        Server.Flags = Server_ServiceConfigsFlags.ClientCreatesConnection
+        Config.WriteXMLDatabase()
+        Dim Again As New SPIComConfig(cSPI, SPIBase.ProductIds.ConnectUltra)
+        Again.InitServiceConfig(ConfigFile(Folder))
+        Again.ServiceConfigList()
+        Assert.Equal(2, Again.CloneConfigDataset().AgentConfigs.Where(Function(a) a.ServiceConfigId = Server.ServiceConfigId).Count)
     End Sub
 
     <Fact>
@@ -106,6 +123,8 @@ Public Class JobsPart1Tests
         Dim Added = Server.DestinationConfigs.Single(Function(c) c.Port = NewPort)
         Added.LimitMbps = 10
         Server.CurrentConnectionConfig = Added
+        ' A server that does not listen here has no listen ports to notify.
+        Server.AllPropertiesChanged()
         Assert.Equal(Added.PortResolved, Server.CurConnPort)
         Assert.Equal(30, Server.CurConnTimeoutSeconds)
         Config.WriteXMLDatabase()
@@ -140,6 +159,12 @@ Public Class JobsPart1Tests
         Dim Refreshed = First.CloneConfigDataset().ServiceConfigs
         Assert.Equal(9S, Refreshed.Single(Function(s) s.ComputerName = "SERVER1").MaxFileCopies)
         Assert.Equal(0S, Refreshed.Single(Function(s) s.ComputerName = LocalName).MaxFileCopies)
+
+        ' A server of a hand-made file that names no database belongs to this computer's database.
+        File.WriteAllText(ConfigFile(Folder), Regex.Replace(File.ReadAllText(ConfigFile(Folder)), "<DBGUID>[^<]*</DBGUID>(\s*<ServerId>\d+</ServerId>\s*<ComputerName>SERVER1<)", "$1"))
+        Dim Third = StartConfig(Folder)
+        Third.FindOrCreateServiceConfig(LocalName, "", AgentConfig_Flags.RunService, BindingTypes.NetTcp, EncryptionTypes.None).RefreshLocalDB()
+        Assert.Equal(9S, Third.CloneConfigDataset().ServiceConfigs.Single(Function(s) s.ComputerName = "SERVER1").MaxFileCopies)
     End Sub
 
     ' Z4 export
@@ -170,6 +195,15 @@ Public Class JobsPart1Tests
         Assert.Empty(Copy.NetAdapters)
         Copy.ServiceConfigs.First().ComputerName = "CHANGED"
         Assert.DoesNotContain("CHANGED", Config.ServiceConfigList().Select(Function(s) s.ComputerName))
+    End Sub
+
+    <Fact>
+    Public Sub CollectorExportAddsTheLocalServersWithoutAnalysis()
+        Dim Config = StartConfig(NewFolder(), SPIBase.ProductIds.SPI_Collector)
+        Config.FindOrCreateServiceConfig("SERVER1", "", AgentConfig_Flags.RunService, BindingTypes.NetTcp, EncryptionTypes.None).Flags = CType(SPIStdEnumLib.ServiceConfigFlags.NoPerformanceAnalysis, Server_ServiceConfigsFlags)
+        Config.FindOrCreateServiceConfig("SERVER2", "", AgentConfig_Flags.RunService, BindingTypes.NetTcp, EncryptionTypes.None)
+        Dim Exported = ReadExport(Config.CloneDBtoXML("R1", "R2", New HashSet(Of String) From {"SERVER2"}))
+        Assert.Equal({"SERVER1", "SERVER2"}, Exported.ServiceConfigs.Select(Function(s) s.ComputerName).OrderBy(Function(n) n))
     End Sub
 
     ''' <summary>Checks the export's signature against the public key it carries.</summary>

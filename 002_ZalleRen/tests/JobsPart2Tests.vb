@@ -103,6 +103,40 @@ Public Class JobsPart2Tests
     End Sub
 
     <Fact>
+    Public Sub MergedNewServerBringsItsOwnConnections()
+        ' The update holds only computers unknown here, and SERVER1 has a connection of its own.
+        Dim Update = ReadExport(ExportOfNewFolder({"SERVER1"}))
+        Update.SourceDatabases(0).DBGUID = Guid.NewGuid
+        Update.ServiceConfigs.Single(Function(s) s.ComputerName = LocalName).Delete()
+        Update.AcceptChanges()
+        Dim Server = Update.ServiceConfigs.Single(Function(s) s.ComputerName = "SERVER1")
+        Dim Own = Update.AgentConnections.AddAgentConnectionsRow(Guid.NewGuid, Server, Server, Server, Update.AgentConfigs.First(Function(a) a.ServiceConfigId = Server.ServiceConfigId), "SERVER1", 1, 0, SPIBase.DBDateZero, 0, 0, 0, 1, 30, "", 1, Date.UtcNow)
+        Update.AcceptChanges()
+
+        Dim Config = StartConfig(NewFolder())
+        Assert.True(Config.MergeConfiguration(Update, "SERVERHOST"))
+        Assert.NotNull(Config.CloneConfigDataset().AgentConnections.FindByConnectionId(Own.ConnectionId))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateOfThisComputerTakesOnlyItsVersionUpdateFlags()
+        Const Mask = Server_ServiceConfigsFlags.VersionUpdateDisabled Or Server_ServiceConfigsFlags.VersionUpdateSuccess
+        Dim Update = ReadExport(ExportOfNewFolder({"SERVER1"}))
+        Update.SourceDatabases(0).DBGUID = Guid.NewGuid
+        Dim Theirs = Update.ServiceConfigs.Single(Function(s) s.ComputerName = LocalName)
+        Theirs.AlterDate = Date.UtcNow.AddDays(1)
+        Theirs.Flags = Server_ServiceConfigsFlags.VersionUpdateDisabled Or Server_ServiceConfigsFlags.TraceIO
+        Update.AcceptChanges()
+
+        Dim Config = StartConfig(NewFolder())
+        Dim Mine = Local(Config)
+        Mine.Flags = Server_ServiceConfigsFlags.VersionUpdateSuccess Or Server_ServiceConfigsFlags.DiscoverOtherServices
+        Config.MergeConfiguration(Update, "SERVERHOST")
+        Dim Merged = Config.CloneConfigDataset().ServiceConfigs.Single(Function(s) s.ServiceConfigId = Mine.ServiceConfigId)
+        Assert.Equal(Server_ServiceConfigsFlags.VersionUpdateDisabled Or Server_ServiceConfigsFlags.DiscoverOtherServices, CType(Merged.Flags, Server_ServiceConfigsFlags))
+    End Sub
+
+    <Fact>
     Public Sub MergeIsRefusedOnAHubWithUserConfigurationAndWithoutADatabase()
         Dim Xml = ExportOfNewFolder({"SERVER1"})
         ' The update as a server's database sends it: its rows carry that database's GUID.
