@@ -7,7 +7,7 @@ dotnet build BackEnd.sln -c Release -nologo -v quiet
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
 runner="$packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 set +e
-mono "$runner" 002_ZalleRen/tests/bin/Release/net48/ZalleRen.Tests.dll -noshadow | tee /tmp/zallen-tests.log
+mono "$runner" ZalleRen/tests/bin/Release/net48/ZalleRen.Tests.dll -noshadow | tee /tmp/zallen-tests.log
 rc=${PIPESTATUS[0]}
 set -e
 summary=$(grep -E 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+' /tmp/zallen-tests.log | tail -1)
