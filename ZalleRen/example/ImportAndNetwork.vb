@@ -3,11 +3,11 @@ Imports System.ServiceModel
 Imports SPIStdBaseWLib
 
 ''' <summary>
-''' The example's part 2: imports the folder's own export into a second folder beside it, deletes
+''' The rest of the example: imports the folder's own export into a second folder beside it, deletes
 ''' a server there, builds a binding, lists the adapters and addresses, checks a sender and shows
 ''' the remote view of a server, printing what each returns.
 ''' </summary>
-Module Part2
+Module ImportAndNetwork
 
     Public Sub Run(Folder As String)
         Folder = Path.GetFullPath(Folder)
@@ -15,7 +15,7 @@ Module Part2
         Config.InitServiceConfig(Path.Combine(Folder, "SyncLockStatus.xml"))
         Dim LocalName As String = MachineName.LocalMachine.ComputerName
 
-        ' Z5 import: this computer and SERVER1 exported, then imported twice into a second folder.
+        ' Import: this computer and SERVER1 exported, then imported twice into a second folder.
         Dim Exported As String = Config.CloneDBtoXML("REG1", "REG2", New HashSet(Of String) From {LocalName.ToUpperInvariant, "SERVER1"})
         Dim SecondFile As String = Path.Combine(Folder.TrimEnd(Path.DirectorySeparatorChar) & "-import", "SyncLockStatus.xml")
         Directory.CreateDirectory(Path.GetDirectoryName(SecondFile))
@@ -24,49 +24,49 @@ Module Part2
         Imported.ReplaceDataset(ReadExport(Exported))
         Imported.ReplaceDataset(ReadExport(Exported))
         Imported.WriteXMLDatabase()
-        ShowFile("Z5 imported twice into " & SecondFile, SecondFile)
+        ShowFile("Imported twice into " & SecondFile, SecondFile)
         Dim NewItems As List(Of String) = Nothing
-        Console.WriteLine($"Z5 UpdateConfiguration with the same export: {Imported.UpdateConfiguration(ReadExport(Exported), NewItems)}, new items: {NewItems.Count}")
-        Console.WriteLine($"Z5 MergeConfiguration of the export (it has no database GUID): {Imported.MergeConfiguration(ReadExport(Exported), "OTHERHOST")}")
+        Console.WriteLine($"UpdateConfiguration with the same export: {Imported.UpdateConfiguration(ReadExport(Exported), NewItems)}, new items: {NewItems.Count}")
+        Console.WriteLine($"MergeConfiguration of the export (it has no database GUID): {Imported.MergeConfiguration(ReadExport(Exported), "OTHERHOST")}")
         Dim FromDatabase As DBAgentConfig = ReadExport(Exported)
         FromDatabase.SourceDatabases(0).DBGUID = Guid.NewGuid
         FromDatabase.AcceptChanges()
-        Console.WriteLine($"Z5 MergeConfiguration of the export as database {FromDatabase.SourceDatabases(0).DBGUID}: {Imported.MergeConfiguration(FromDatabase, "OTHERHOST")}")
+        Console.WriteLine($"MergeConfiguration of the export as database {FromDatabase.SourceDatabases(0).DBGUID}: {Imported.MergeConfiguration(FromDatabase, "OTHERHOST")}")
 
-        ' Z6 delete
+        ' Delete
         Dim Server As ServiceConfig = Imported.FindOrCreateServiceConfig("SERVER1", "", AgentConfig_Flags.RunService, BindingTypes.NetTcp, EncryptionTypes.None)
         Imported.DeleteServiceConfig(Server.ServiceConfigId)
-        ShowFile("Z6 after deleting SERVER1", SecondFile)
+        ShowFile("After deleting SERVER1", SecondFile)
 
-        ' Z7 one binding
+        ' One binding
         Dim Pipe = DirectCast(Config.CreateBinding(BindingTypes.NamedPipe, EncryptionTypes.None, 4096, True, 10), NetNamedPipeBinding)
-        Console.WriteLine($"Z7 {Pipe.Name} for 4096 bytes and 10 s: MaxBufferPoolSize={Pipe.MaxBufferPoolSize}, MaxReceivedMessageSize={Pipe.MaxReceivedMessageSize}, SendTimeout={Pipe.SendTimeout}, MaxConnections={Pipe.MaxConnections}, Security={Pipe.Security.Mode}")
+        Console.WriteLine($"Binding {Pipe.Name} for 4096 bytes and 10 s: MaxBufferPoolSize={Pipe.MaxBufferPoolSize}, MaxReceivedMessageSize={Pipe.MaxReceivedMessageSize}, SendTimeout={Pipe.SendTimeout}, MaxConnections={Pipe.MaxConnections}, Security={Pipe.Security.Mode}")
 
-        ' Z8 adapters and addresses
+        ' Adapters and addresses
         For Each Adapter As NetAdapterConfig In Config.AllAdapters
-            Console.WriteLine($"Z8 adapter {Adapter.AdapterId}: {Adapter.NetworkInterfaceType}, flags {Adapter.Flags}")
+            Console.WriteLine($"Adapter {Adapter.AdapterId}: {Adapter.NetworkInterfaceType}, flags {Adapter.Flags}")
         Next
-        Console.WriteLine($"Z8 use all adapters={Config.UseAllAdapters}, listen on {String.Join(", ", From a In Config.ListenAdapterList Select a.AdapterId)}, changes pending={Config.AnyChangesPending}")
+        Console.WriteLine($"Use all adapters={Config.UseAllAdapters}, listen on {String.Join(", ", From a In Config.ListenAdapterList Select a.AdapterId)}, changes pending={Config.AnyChangesPending}")
         Dim Local As ServiceConfig = Config.FindOrCreateServiceConfig(LocalName, "", AgentConfig_Flags.RunService, BindingTypes.NetTcp, EncryptionTypes.None)
-        Console.WriteLine($"Z8 base addresses of {LocalName} for FSC: {String.Join(", ", Local.BaseAddresses("FSC", True).AsEnumerable)}")
+        Console.WriteLine($"Base addresses of {LocalName} for FSC: {String.Join(", ", Local.BaseAddresses("FSC", True).AsEnumerable)}")
         For Each Connection As ConnectionConfig In Local.AvailableConnectionConfigs()
-            Console.WriteLine($"Z8 {Connection.ListDisplay.Trim()}: {String.Join(", ", Connection.BaseAddrList())}")
+            Console.WriteLine($"Addresses of {Connection.ListDisplay.Trim()}: {String.Join(", ", Connection.BaseAddrList())}")
         Next
 
-        ' Z9 checks
+        ' Checks
         Try
             Config.ValidateSendersIPAddress("SERVER1", "203.0.113.9")
-            Console.WriteLine("Z9 sender 203.0.113.9 of SERVER1 accepted")
+            Console.WriteLine("Sender 203.0.113.9 of SERVER1 accepted")
         Catch ex As SPIException
-            Console.WriteLine($"Z9 sender 203.0.113.9 of SERVER1 refused: {ex.Message}")
+            Console.WriteLine($"Sender 203.0.113.9 of SERVER1 refused: {ex.Message}")
         End Try
-        Console.WriteLine($"Z9 routing service needed={Config.NeedRoutingService()}")
+        Console.WriteLine($"Routing service needed={Config.NeedRoutingService()}")
 
-        ' Z10 remote view
+        ' Remote view
         Dim View As ComputerConfig = Config.FindOrCreateComputerConfig("SERVER1")
-        Console.WriteLine($"Z10 {View.ComputerName}: {View.DestinationConfigs.Count} destinations, current {View.CurConnAccessName} {View.CurConnBindingType} port {View.CurConnPort} {View.CurConnEncryptionType}")
+        Console.WriteLine($"Remote view of {View.ComputerName}: {View.DestinationConfigs.Count} destinations, current {View.CurConnAccessName} {View.CurConnBindingType} port {View.CurConnPort} {View.CurConnEncryptionType}")
         For Each Destination As OutboundConnection In View.AvailableConnectionConfigs
-            Console.WriteLine($"Z10 {Destination.ListDisplay.Trim()}: {String.Join(", ", Destination.BaseAddrList())}")
+            Console.WriteLine($"Remote view, {Destination.ListDisplay.Trim()}: {String.Join(", ", Destination.BaseAddrList())}")
         Next
     End Sub
 

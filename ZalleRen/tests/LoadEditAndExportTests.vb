@@ -7,9 +7,9 @@ Imports Microsoft.Win32
 Imports Xunit
 
 ''' <summary>Load, list and find, edit and save, export: the jobs as the client runs them.</summary>
-Public Class JobsPart1Tests
+Public Class LoadEditAndExportTests
 
-    ' Z1 load
+    ' Load
     <Fact>
     Public Sub FirstStartCreatesTheLocalConfigurationAndTheSecondReadsItBack()
         Dim Folder = NewFolder()
@@ -62,7 +62,7 @@ Public Class JobsPart1Tests
         End Try
     End Function
 
-    ' Z2 list and find
+    ' List and find
     <Fact>
     Public Sub ServersAreFoundWhateverTheCaseAndNewOnesGetTheirAgents()
         Dim Config = StartConfig(NewFolder())
@@ -108,7 +108,7 @@ Public Class JobsPart1Tests
         Assert.Contains("9032", New SPIComConfig(cSPI, SPIBase.ProductIds.SPI_QS).PortDescription)
     End Sub
 
-    ' Z3 edit and save
+    ' Edit and save
     <Fact>
     Public Sub EditedServerAndConnectionsSurviveSaveAndReload()
         Dim Folder = NewFolder()
@@ -167,7 +167,7 @@ Public Class JobsPart1Tests
         Assert.Equal(9S, Third.CloneConfigDataset().ServiceConfigs.Single(Function(s) s.ComputerName = "SERVER1").MaxFileCopies)
     End Sub
 
-    ' Z4 export
+    ' Export
     <Fact>
     Public Sub ExportsAreSignedAndHoldOnlyTheServersAskedFor()
         Dim Config = StartWithSharedFile()

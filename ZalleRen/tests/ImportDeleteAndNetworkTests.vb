@@ -7,11 +7,11 @@ Imports System.ServiceModel.Security
 Imports Xunit
 
 ''' <summary>Import and merge, delete, WCF bindings, adapters and addresses, checks, the remote view.</summary>
-Public Class JobsPart2Tests
+Public Class ImportDeleteAndNetworkTests
 
     ''' <summary>
-    ''' A configuration in a folder of its own with the servers named, exported as Z4 does it for this
-    ''' computer and those servers (signed XML).
+    ''' A configuration in a folder of its own with the servers named, exported by CloneDBtoXML for
+    ''' this computer and those servers (signed XML).
     ''' </summary>
     Private Shared Function ExportOfNewFolder(Servers As String(), Optional Prepare As Action(Of SPIComConfig) = Nothing) As String
         Dim Source = StartConfig(NewFolder())
@@ -27,7 +27,7 @@ Public Class JobsPart2Tests
         Return Config.FindOrCreateServiceConfig(LocalName, "", AgentConfig_Flags.RunService, BindingTypes.NetTcp, EncryptionTypes.None)
     End Function
 
-    ' Z5 import and merge
+    ' Import and merge
     <Fact>
     Public Sub ImportedExportGivesItsServersAgentsAndConnectionsOnceAndIsSaved()
         Dim Xml = ExportOfNewFolder({"SERVER1"})
@@ -160,7 +160,7 @@ Public Class JobsPart2Tests
         Assert.DoesNotContain(Config.CloneConfigDataset().ServiceConfigs, Function(s) s.ComputerName = "SERVER1")
     End Sub
 
-    ' Z6 delete
+    ' Delete
     <Fact>
     Public Sub DeletedServerIsGoneFromMemoryAndFile()
         Dim Folder = NewFolder()
@@ -202,7 +202,7 @@ Public Class JobsPart2Tests
         Assert.Equal({Fresh.ServiceConfigId}, ReadFile(Folder).ServiceConfigs.Select(Function(s) s.ServiceConfigId))
     End Sub
 
-    ' Z7 WCF bindings (NetTcp, its MTOM variant, WSDualHttp and NetTcpContext cannot be built
+    ' WCF bindings (NetTcp, its MTOM variant, WSDualHttp and NetTcpContext cannot be built
     ' under Mono, whose WCF lacks parts of them; see the README).
     <Fact>
     Public Sub EachHandledBindingTypeGetsItsBinding()
@@ -281,7 +281,7 @@ Public Class JobsPart2Tests
         Assert.NotEqual("net.tcp://SERVER1:9033/FSC", Other.Elements.Find(Of TcpTransportBindingElement)().ConnectionPoolSettings.GroupName)
     End Sub
 
-    ' Z8 adapters and addresses
+    ' Adapters and addresses
     ''' <summary>This computer's interfaces as AllAdapters lists them (loopback and tunnels left out).</summary>
     Private Shared Function Interfaces() As List(Of NetworkInterface)
         Return NetworkInterface.GetAllNetworkInterfaces().Where(Function(n) n.NetworkInterfaceType <> NetworkInterfaceType.Loopback AndAlso n.NetworkInterfaceType <> NetworkInterfaceType.Tunnel).ToList
@@ -335,7 +335,7 @@ Public Class JobsPart2Tests
         Assert.Equal({New Uri($"net.tcp://{IPv4}:{Tcp.PortResolved}")}, Tcp.BaseAddrList())
     End Sub
 
-    ' Z9 checks
+    ' Checks
     <Fact>
     Public Sub SendersAreCheckedAgainstTheServerAndItsRoutedConnections()
         ' SERVER1 sends from 10.0.0.5 and routes this computer's connection to SERVER2, whose
@@ -363,7 +363,7 @@ Public Class JobsPart2Tests
         Assert.Throws(Of SPIException)(Sub() Config.ValidateSendersIPAddress("SERVER2", "10.0.0.7"))
     End Sub
 
-    ' Z10 remote view
+    ' Remote view
     <Fact>
     Public Sub RemoteViewShowsTheConnectionsToTheServer()
         Dim Config = StartConfig(NewFolder())
