@@ -761,18 +761,18 @@ Done:
                      Select a).ToList
 
 
-                Dim DestinationServiceConfigId As Guid
-                Dim destSCfg As ComputerConfig
+                Dim LocalServiceConfigId As Guid
+                Dim LocalComputerConfig As ComputerConfig
 
                 ' New connection rows need the local machine's ServiceConfigId. For another
                 ' computer, FindOrCreateComputerConfig may construct a second ComputerConfig,
                 ' which runs its own build.
                 If ComputerNameUpper = MachineName.LocalMachine.ComputerNameUpper Then
-                    destSCfg = Me
+                    LocalComputerConfig = Me
                 Else
-                    destSCfg = clsSPIComConfig.FindOrCreateComputerConfig(MachineName.LocalMachine.ComputerName)
+                    LocalComputerConfig = clsSPIComConfig.FindOrCreateComputerConfig(MachineName.LocalMachine.ComputerName)
                 End If
-                DestinationServiceConfigId = destSCfg.ServiceConfigId
+                LocalServiceConfigId = LocalComputerConfig.ServiceConfigId
 
                 For Each AgentConfig In ComputerAgentConfigs
 
@@ -825,7 +825,7 @@ Done:
                                     ' The source is the local machine's service config, while
                                     ' destination and route are this computer. The rows describe
                                     ' connections from the local machine to this computer.
-                                    .SourceServiceConfigId = DestinationServiceConfigId
+                                    .SourceServiceConfigId = LocalServiceConfigId
                                     .TimeoutSeconds = 0
                                 End With
                                 clsSPIComConfig.s_DBConfig.AgentConnections.AddAgentConnectionsRow(newAgentConnectionRow)

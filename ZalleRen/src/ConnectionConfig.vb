@@ -256,22 +256,22 @@ Public Class ConnectionConfig
 				' goes through the setter, which takes the write lock again, so the lock must
 				' accept a second write lock from the same thread.
 				If _AgentConfigsRow Is Nothing OrElse _AgentConfigsRow.RowState = DataRowState.Deleted OrElse _AgentConfigsRow.RowState = DataRowState.Detached Then
-					Dim LastAgentConfigsRow As DBAgentConfig.AgentConfigsRow = Nothing
+					Dim ReloadedAgentConfigsRow As DBAgentConfig.AgentConfigsRow = Nothing
 					' A named-pipe row is matched by binding type rather than id, so a reloaded
 					' table with a new id still matches; the first such row wins. Other bindings
 					' must keep the same AgentConfigId.
 					If _LastAgentConfigRow.BindingType = MFTEnums.BindingTypes.NamedPipe Then
-						LastAgentConfigsRow = (From a As DBAgentConfig.AgentConfigsRow In m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs Where a.BindingType = MFTEnums.BindingTypes.NamedPipe Select a).FirstOrDefault
+						ReloadedAgentConfigsRow = (From a As DBAgentConfig.AgentConfigsRow In m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs Where a.BindingType = MFTEnums.BindingTypes.NamedPipe Select a).FirstOrDefault
 					Else
-						LastAgentConfigsRow = (From a As DBAgentConfig.AgentConfigsRow In m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs Where a.AgentConfigId = _LastAgentConfigRow.AgentConfigId Select a).FirstOrDefault
+						ReloadedAgentConfigsRow = (From a As DBAgentConfig.AgentConfigsRow In m_ServiceConfig.clsSPIComConfig.s_DBConfig.AgentConfigs Where a.AgentConfigId = _LastAgentConfigRow.AgentConfigId Select a).FirstOrDefault
 					End If
 					' If no row is found, the old reference is kept and the getter keeps serving
 					' the detached copy.
-					If LastAgentConfigsRow Is Nothing Then
+					If ReloadedAgentConfigsRow Is Nothing Then
 						If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg($"AgentConfigsRow not found for AgentConfigId={_LastAgentConfigRow.AgentConfigId}", True, True)
 						Return
 					End If
-					AgentConfigsRow = LastAgentConfigsRow
+					AgentConfigsRow = ReloadedAgentConfigsRow
 				End If
 			End Using
 		Catch ex As Exception

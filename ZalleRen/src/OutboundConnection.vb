@@ -227,7 +227,7 @@ Public Class OutboundConnection
                     LogV.AppendFormat("BaseAddrList AdapterId={0}", Adapter.AdapterId)
                     Dim IPs As Net.NetworkInformation.UnicastIPAddressInformationCollection = matchingAdapter.GetIPProperties.UnicastAddresses
                     Dim IPv4Addr As String = ""
-                    Dim IPv6Addr As String = ""
+                    Dim SelectedAddr As String = ""
                     For Each LipInfo As Net.NetworkInformation.UnicastIPAddressInformation In IPs
                         Dim IPAddr As String = LipInfo.Address.ToString
                         If IPAddr.Contains(":") Then
@@ -244,19 +244,19 @@ Public Class OutboundConnection
 
                         ' This holds the last address seen, of either family; the check below
                         ' swaps in the IPv4 address when one exists.
-                        IPv6Addr = IPAddr
+                        SelectedAddr = IPAddr
                     Next
 
                     ' One address per adapter is used. A bracketed IPv6 address is kept only when
                     ' the adapter has no IPv4 address; otherwise the last IPv4 address found wins.
-                    If Len(IPv6Addr) > 0 Then
+                    If Len(SelectedAddr) > 0 Then
                         If Len(IPv4Addr) > 0 Then
-                            IPv6Addr = IPv4Addr
+                            SelectedAddr = IPv4Addr
                         End If
-                        addrList.Add(BaseUri(IPv6Addr))
+                        addrList.Add(BaseUri(SelectedAddr))
 
                         LogV.Append(Environment.NewLine)
-                        LogV.AppendFormat("Returning IP Address={0}", IPv6Addr)
+                        LogV.AppendFormat("Returning IP Address={0}", SelectedAddr)
                     End If
                     If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(LogV.ToString, True, True)
                 End If

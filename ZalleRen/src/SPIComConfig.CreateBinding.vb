@@ -33,7 +33,7 @@ Partial Public Class SPIComConfig
         Dim oNetMsmqBinding As NetMsmqBinding
         Dim oNetNamedPipeBinding As NetNamedPipeBinding
         Dim oNetTcpBinding As NetTcpBinding
-        Dim oPartnerBinding As Binding
+        Dim oUdpBinding As Binding
         Dim oWSHttpBinding As WSHttpBinding
         Dim oWSFederationHttpBinding As WSFederationHttpBinding
         Dim oWSDualHttpBinding As WSDualHttpBinding
@@ -257,13 +257,13 @@ Partial Public Class SPIComConfig
                         ' is replaced.
                         For iCtr As Integer = 0 To oCustomBinding.Elements.Count() - 1 Step 1
                             If TypeOf (oCustomBinding.Elements.Item(iCtr)) Is MessageEncodingBindingElement Then
-                                Dim oBinaryEncodingBindingElement As New MtomMessageEncodingBindingElement()
+                                Dim oMtomEncodingBindingElement As New MtomMessageEncodingBindingElement()
 
                                 ' Set the properties for the new message encoding element:
-                                oBinaryEncodingBindingElement.MaxBufferSize = MaxMessageSize
-                                oBinaryEncodingBindingElement.MaxReadPoolSize = 64
-                                oBinaryEncodingBindingElement.MaxWritePoolSize = 16
-                                With oBinaryEncodingBindingElement.ReaderQuotas
+                                oMtomEncodingBindingElement.MaxBufferSize = MaxMessageSize
+                                oMtomEncodingBindingElement.MaxReadPoolSize = 64
+                                oMtomEncodingBindingElement.MaxWritePoolSize = 16
+                                With oMtomEncodingBindingElement.ReaderQuotas
                                     .MaxDepth = 32I
                                     ' These quotas are set afresh on the new encoder and
                                     ' differ from the TCP ones above. String content is
@@ -277,7 +277,7 @@ Partial Public Class SPIComConfig
 
                                 ' Replace the original text encoding element
                                 ' with the new one.
-                                oCustomBinding.Elements(iCtr) = oBinaryEncodingBindingElement
+                                oCustomBinding.Elements(iCtr) = oMtomEncodingBindingElement
                                 If SPIBaseSource.cSPI.cSPILog.LogIsActive Then
                                     SPIBaseSource.cSPI.cSPILog.InsertMsg("Binding altered to Mtom", True, True)
                                 End If
@@ -565,17 +565,17 @@ Partial Public Class SPIComConfig
                     ' assembly makes Load throw. A missing type makes CreateInstance return
                     ' Nothing, which then fails at GetType. Either way the Catch below logs
                     ' the error and rethrows it.
-                    oPartnerBinding = DirectCast([Assembly].Load(New AssemblyName("System.ServiceModel.Channels, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")).CreateInstance("System.ServiceModel.UdpBinding"), Binding)
-                    oType = oPartnerBinding.GetType
+                    oUdpBinding = DirectCast([Assembly].Load(New AssemblyName("System.ServiceModel.Channels, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35")).CreateInstance("System.ServiceModel.UdpBinding"), Binding)
+                    oType = oUdpBinding.GetType
                     ' Properties are set by name. A property name the type lacks gives Nothing
                     ' from GetProperty and a NullReferenceException here. The product is
                     ' computed as Integer before it is boxed.
-                    oType.GetProperty("MaxBufferPoolSize").SetValue(oPartnerBinding, MaxMessageSize * 3I, Nothing)
-                    oType.GetProperty("MaxReceivedMessageSize").SetValue(oPartnerBinding, MaxMessageSize, Nothing)
+                    oType.GetProperty("MaxBufferPoolSize").SetValue(oUdpBinding, MaxMessageSize * 3I, Nothing)
+                    oType.GetProperty("MaxReceivedMessageSize").SetValue(oUdpBinding, MaxMessageSize, Nothing)
                     ' The custom binding is built from the elements the UDP binding creates at
                     ' this point. Size settings must therefore be applied before this
-                    ' constructor, not on oPartnerBinding afterwards.
-                    oCustomBinding = New CustomBinding(oPartnerBinding)
+                    ' constructor, not on oUdpBinding afterwards.
+                    oCustomBinding = New CustomBinding(oUdpBinding)
                     For iCtr As Integer = 0 To oCustomBinding.Elements.Count() - 1 Step 1
                         If TypeOf (oCustomBinding.Elements.Item(iCtr)) Is MessageEncodingBindingElement Then
                             Dim oBinaryEncodingBindingElement As New BinaryMessageEncodingBindingElement()

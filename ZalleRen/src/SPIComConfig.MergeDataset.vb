@@ -204,9 +204,9 @@ Partial Public Class SPIComConfig : Implements IDisposable
                 '***
                 For Each t In ImportDB.ServiceConfigs.Rows
                     Dim tsc = CType(t, DBAgentConfig.ServiceConfigsRow)
-                    Dim ImportSrcSvcCfgs = (From c In ImportDB.AgentConnections
-                                            Where c.SourceServiceConfigId = tsc.ServiceConfigId
-                                            Select c).ToList
+                    Dim ImportConnections = (From c In ImportDB.AgentConnections
+                                             Where c.SourceServiceConfigId = tsc.ServiceConfigId
+                                             Select c).ToList
                     ' Import ServiceConfigIds are mapped to local ids through ComputerName, among
                     ' rows with DBGUID = NewDBGuid. For example, if import row 5 is "HostB" and
                     ' the local NewDBGuid row for "HostB" has id 12, the connection's
@@ -219,22 +219,22 @@ Partial Public Class SPIComConfig : Implements IDisposable
                     ' Connections are added only when source, destination and route all resolve to
                     ' local rows. Any unresolved endpoint skips that connection.
                     If TargetSrcSvcCfg Is Nothing Then Continue For
-                    For Each ac In ImportSrcSvcCfgs
-                        Dim TempDestSrcSvcCfg = (From s In ImportDB.ServiceConfigs
-                                                 Where s.ServiceConfigId = ac.DestServiceConfigId
-                                                 Select s.ComputerName).FirstOrDefault
+                    For Each ac In ImportConnections
+                        Dim ImportDestComputerName = (From s In ImportDB.ServiceConfigs
+                                                      Where s.ServiceConfigId = ac.DestServiceConfigId
+                                                      Select s.ComputerName).FirstOrDefault
                         Dim TargetDestSrcSvcCfg = (From s In s_DBConfig.ServiceConfigs
                                                    Where s.DBGUID = NewDBGuid AndAlso
-                                                         s.ComputerName = TempDestSrcSvcCfg
+                                                         s.ComputerName = ImportDestComputerName
                                                    Order By s.DBGUID
                                                    Select s).FirstOrDefault
                         If TargetDestSrcSvcCfg Is Nothing Then Continue For
-                        Dim TempRouteSrcSvcCfg = (From s In ImportDB.ServiceConfigs
-                                                  Where s.ServiceConfigId = ac.RouteServiceConfigId
-                                                  Select s.ComputerName).FirstOrDefault
+                        Dim ImportRouteComputerName = (From s In ImportDB.ServiceConfigs
+                                                       Where s.ServiceConfigId = ac.RouteServiceConfigId
+                                                       Select s.ComputerName).FirstOrDefault
                         Dim TargetRouteSrcSvcCfg = (From s In s_DBConfig.ServiceConfigs
                                                     Where s.DBGUID = NewDBGuid AndAlso
-                                                          s.ComputerName = TempRouteSrcSvcCfg
+                                                          s.ComputerName = ImportRouteComputerName
                                                     Order By s.DBGUID
                                                     Select s).FirstOrDefault
                         If TargetRouteSrcSvcCfg Is Nothing Then Continue For

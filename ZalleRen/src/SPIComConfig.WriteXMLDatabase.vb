@@ -100,9 +100,9 @@ Partial Public Class SPIComConfig
 				SENECADB.AcceptChanges()
 
 				'remove all pre-2.00.10 HostP1 names 
-				For Each hostP1Name In (From h In SENECADB.NetAdapters Where (h.Flags And 3) = 0 Select h).ToList
+				For Each netAdapter In (From h In SENECADB.NetAdapters Where (h.Flags And 3) = 0 Select h).ToList
 					' NetAdapters with neither of the two low flag bits set are dropped.
-					hostP1Name.Delete()
+					netAdapter.Delete()
 				Next
 				SENECADB.AcceptChanges()
 

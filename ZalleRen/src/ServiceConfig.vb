@@ -1017,13 +1017,13 @@ Public Class ServiceConfig
                 If PortNumber = 0 Then PortNumber = clsSPIComConfig.DefaultTCPPort
                 Dim EncryptionType As Integer = DAC.a.EncryptionType
                 If EncryptionType = 0 Then EncryptionType = ConnectionConfig.DefaultEncryptionType
-                Dim cfg1 = (From d In DestinationConfigs
-                            Where d.BindingType = CType(DAC.a.BindingType, BindingTypes) AndAlso
-                                d.EncryptionTypeResolved = CType(EncryptionType, EncryptionTypes) AndAlso
-                                d.PortResolved = PortNumber
-                            Select True).FirstOrDefault
+                Dim DestinationExists = (From d In DestinationConfigs
+                                         Where d.BindingType = CType(DAC.a.BindingType, BindingTypes) AndAlso
+                                             d.EncryptionTypeResolved = CType(EncryptionType, EncryptionTypes) AndAlso
+                                             d.PortResolved = PortNumber
+                                         Select True).FirstOrDefault
 
-                If Not cfg1 Then
+                If Not DestinationExists Then
                     If DestExchangeConfig Is Nothing OrElse
                             DestExchangeConfig.BindingType <> CType(DAC.a.BindingType, BindingTypes) OrElse
                             DestExchangeConfig.EncryptionTypeResolved <> CType(EncryptionType, EncryptionTypes) OrElse
@@ -1059,40 +1059,40 @@ Public Class ServiceConfig
 
                 ' For a remote computer, the local computer's service config is found or
                 ' created, and it becomes the source of the connection rows made below.
-                Dim DCfgSCfgRow As ServiceConfig
+                Dim ServiceConfigLocal As ServiceConfig
                 If ComputerNameUpper = MachineName.LocalMachine.ComputerNameUpper Then
-                    DCfgSCfgRow = Me
+                    ServiceConfigLocal = Me
                 Else
-                    DCfgSCfgRow = clsSPIComConfig.FindOrCreateServiceConfig(MachineName.LocalMachine.ComputerName, "", AgentConfig_Flags.RunService, BindingTypes.Tcp, EncryptionTypes.None, 0, 0)
+                    ServiceConfigLocal = clsSPIComConfig.FindOrCreateServiceConfig(MachineName.LocalMachine.ComputerName, "", AgentConfig_Flags.RunService, BindingTypes.Tcp, EncryptionTypes.None, 0, 0)
                 End If
 
-                Dim DCfgSCfgIndex1 As Guid = DCfgSCfgRow.ServiceConfigId
+                Dim ServiceConfigIdLocal As Guid = ServiceConfigLocal.ServiceConfigId
                 ' When more than one unconnected agent exists, agents flagged
                 ' IsScheduleService are skipped. A single agent is used whatever its flags.
-                For Each DcfgR2 In DestAgentCfgs
+                For Each DestAgentCfg In DestAgentCfgs
 
                     ' Find the first DestinationConfig that matches the BindingType, port number, and encryption type for this DestinationConfig.
-                    If DestAgentCfgs.Count <= 1 OrElse (DcfgR2.Flags And AgentConfig_Flags.IsScheduleService) = 0 Then
-                        Dim PortNumber As Integer = DcfgR2.PortNumber
+                    If DestAgentCfgs.Count <= 1 OrElse (DestAgentCfg.Flags And AgentConfig_Flags.IsScheduleService) = 0 Then
+                        Dim PortNumber As Integer = DestAgentCfg.PortNumber
                         If PortNumber = 0 Then PortNumber = clsSPIComConfig.DefaultTCPPort
-                        Dim EncryptionType As Integer = DcfgR2.EncryptionType
+                        Dim EncryptionType As Integer = DestAgentCfg.EncryptionType
                         If EncryptionType = 0 Then EncryptionType = ConnectionConfig.DefaultEncryptionType
-                        Dim DestinationCfg = (From d In DestinationConfigs
-                                              Where d.BindingType = CType(DcfgR2.BindingType, BindingTypes) AndAlso
-                                                 d.EncryptionTypeResolved = CType(EncryptionType, EncryptionTypes) AndAlso
-                                                 d.PortResolved = PortNumber
-                                              Select True).FirstOrDefault
+                        Dim DestinationExists = (From d In DestinationConfigs
+                                                 Where d.BindingType = CType(DestAgentCfg.BindingType, BindingTypes) AndAlso
+                                                    d.EncryptionTypeResolved = CType(EncryptionType, EncryptionTypes) AndAlso
+                                                    d.PortResolved = PortNumber
+                                                 Select True).FirstOrDefault
 
-                        If Not DestinationCfg Then
+                        If Not DestinationExists Then
                             If DestExchangeConfig Is Nothing OrElse
-                                  DestExchangeConfig.BindingType <> CType(DcfgR2.BindingType, BindingTypes) OrElse
+                                  DestExchangeConfig.BindingType <> CType(DestAgentCfg.BindingType, BindingTypes) OrElse
                                       DestExchangeConfig.EncryptionTypeResolved <> CType(EncryptionType, EncryptionTypes) OrElse
                                       DestExchangeConfig.PortResolved <> PortNumber Then
                                 ' Create New AgentConnectionsRow so that the new ConnectionConfig is loaded with an AgentConnection.AccessName
                                 Dim NewACR As DBAgentConfig.AgentConnectionsRow = clsSPIComConfig.s_DBConfig.AgentConnections.NewAgentConnectionsRow
                                 With NewACR
 
-                                    .AccessName = DcfgR2.AccessName
+                                    .AccessName = DestAgentCfg.AccessName
                                     .AlterDate = DBDateZero
                                     .BestBytesPerMS = 0
                                     .Compression = 0
@@ -1104,10 +1104,10 @@ Public Class ServiceConfig
                                     .LimitPercentOfNet = 1
                                     .PerformanceTestDate = DBDateZero
                                     .Priority = 100
-                                    .RouteAgentConfigId = DcfgR2.AgentConfigId
+                                    .RouteAgentConfigId = DestAgentCfg.AgentConfigId
                                     .RouteServiceConfigId = ServiceConfigsRow.ServiceConfigId
                                     .SendIPAddress = ""
-                                    .SourceServiceConfigId = DCfgSCfgIndex1
+                                    .SourceServiceConfigId = ServiceConfigIdLocal
                                     .TimeoutSeconds = 0
                                     clsSPIComConfig.s_DBConfig.AgentConnections.AddAgentConnectionsRow(NewACR)
                                     ' AcceptChanges leaves the new connection row Unchanged
@@ -1116,10 +1116,10 @@ Public Class ServiceConfig
                                     ' lower Priority.
                                     clsSPIComConfig.s_DBConfig.AgentConnections.AcceptChanges()
                                     If cSPI.cSPILog.LogIsActive Then
-                                        cSPI.cSPILog.InsertMsg(String.Format("Created default AgentConnectionsRow from {0} to AccessName={1}, EncryptionType={2}", MachineName.LocalMachine.ComputerName, .AccessName, CType(DcfgR2.EncryptionType, EncryptionTypes)), True, True)
+                                        cSPI.cSPILog.InsertMsg(String.Format("Created default AgentConnectionsRow from {0} to AccessName={1}, EncryptionType={2}", MachineName.LocalMachine.ComputerName, .AccessName, CType(DestAgentCfg.EncryptionType, EncryptionTypes)), True, True)
                                     End If
                                 End With
-                                Dim NewCC As New ConnectionConfig(Me, DcfgR2, NewACR)
+                                Dim NewCC As New ConnectionConfig(Me, DestAgentCfg, NewACR)
 
                                 If Not clsSPIComConfig.ForLocalConfigUtility Then
                                     If (NewCC.EnableUseForConfiguration AndAlso DestExchangeConfig Is Nothing) OrElse
@@ -1894,11 +1894,11 @@ Public Class ServiceConfig
         ' The export keeps every service config that is a route or a destination of a
         ' connection whose source is this service, plus this service itself. All other
         ' ServiceConfigs rows are deleted from the copy.
-        Dim SrcSvcCfgIds =
+        Dim DestSvcCfgIds =
                 (From c In localConfigDB.AgentConnections
                  Where c.SourceServiceConfigId = ServiceConfigId
                  Select c.DestServiceConfigId).Distinct.ToList
-        For Each SCIdR In SrcSvcCfgIds
+        For Each SCIdR In DestSvcCfgIds
             If Not ListServiceConfigId.Contains(SCIdR) Then ListServiceConfigId.Add(SCIdR)
         Next
 
