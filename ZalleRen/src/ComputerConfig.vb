@@ -1196,11 +1196,9 @@ Done:
             FirstCallId = cSPI.SPIEnter(ModuleName & "." & MethodInfo.GetCurrentMethod.Name,
                                         SPIBase.EnterExitTraceLevels.Low)
             Me.AvailableConnectionConfigs.Clear()
-            ' This local variable shadows the property, so the property is reached through Me.
-            Dim AvailableConnectionConfigs As List(Of OutboundConnection) = (From c In Me.DestinationConfigs _
-                                                                             Order By c.Priority, c.BindingType, c.Port _
-                                                                            Select c).ToList
-            Me.AvailableConnectionConfigs.AddRange(AvailableConnectionConfigs)
+            Me.AvailableConnectionConfigs.AddRange(From c In Me.DestinationConfigs _
+                                                   Order By c.Priority, c.BindingType, c.Port _
+                                                   Select c)
             If DestExchangeConfig IsNot Nothing AndAlso Not Me.AvailableConnectionConfigs.Contains(DestExchangeConfig) Then
                 Me.AvailableConnectionConfigs.Add(DestExchangeConfig)
             End If

@@ -568,8 +568,7 @@ Public Class ConnectionConfig
 				Return False
 			End If
 			For Each ListenPort In m_ServiceConfig.ListenPorts
-				' CObj forces a reference comparison with this instance.
-				If CObj(ListenPort) IsNot Me AndAlso ListenPort.UseForConfiguration Then
+				If ListenPort IsNot Me AndAlso ListenPort.UseForConfiguration Then
 					Return False
 				End If
 			Next

@@ -597,7 +597,7 @@ Partial Public Class SPIComConfig
                             ' with the new one.
                             oCustomBinding.Elements(iCtr) = oBinaryEncodingBindingElement
                             If SPIBaseSource.cSPI.cSPILog.LogIsActive Then
-                                SPIBaseSource.cSPI.cSPILog.InsertMsg("Binding altered to " & "Binary", True, True)
+                                SPIBaseSource.cSPI.cSPILog.InsertMsg("Binding altered to Binary", True, True)
                             End If
                         End If
                     Next iCtr

@@ -28,13 +28,13 @@ Partial Public Class SPIComConfig
             ' the cache and the tables out of step.
             Using SPIReaderWriterWait.CreateWriteLock(s_LockDBAndConfig)
                 If s_DBConfig Is Nothing Then Throw New ApplicationException("The configuration database has not been loaded.")
-                Dim ComputerName As String = (From s In s_DBConfig.ServiceConfigs).Where(Function(s) CBool(s.ServiceConfigId = ServiceConfigId)).Select(Function(s) s.ComputerName).FirstOrDefault
+                Dim ComputerName As String = (From s In s_DBConfig.ServiceConfigs).Where(Function(s) s.ServiceConfigId = ServiceConfigId).Select(Function(s) s.ComputerName).FirstOrDefault
                 ' An unknown id returns quietly, with no change and no save.
                 If ComputerName Is Nothing Then Exit Sub
                 ' Cache keys are upper-invariant computer names, so the cache entry goes even if
                 ' the row check below exits.
                 s_ServiceConfigs.Remove(ComputerName.ToUpperInvariant)
-                Dim ServiceConfigRow As DBAgentConfig.ServiceConfigsRow = (From d In s_DBConfig.ServiceConfigs).Where(Function(d) CBool(d.ServiceConfigId = ServiceConfigId)).Select(Function(d) d).FirstOrDefault
+                Dim ServiceConfigRow As DBAgentConfig.ServiceConfigsRow = (From d In s_DBConfig.ServiceConfigs).Where(Function(d) d.ServiceConfigId = ServiceConfigId).FirstOrDefault
                 If ServiceConfigRow Is Nothing OrElse ServiceConfigRow.RowState = DataRowState.Detached OrElse ServiceConfigRow.RowState = DataRowState.Deleted Then Exit Sub
                 ' Linked agent rows are deleted and committed before the service row, so no linked
                 ' agent row remains when it goes.

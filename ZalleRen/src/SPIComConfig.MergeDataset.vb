@@ -171,8 +171,7 @@ Partial Public Class SPIComConfig : Implements IDisposable
                         ' imported AgentConfigIds, are added.
                         s_DBConfig.AcceptChanges()
                     End If
-                    For Each row In agentConfigs
-                        Dim xs = CType(row, DBAgentConfig.AgentConfigsRow)
+                    For Each xs In agentConfigs
                         Dim newAgentCfg = s_DBConfig.AgentConfigs.NewAgentConfigsRow
                         ' AgentConfigId is copied unchanged so that RouteAgentConfigId on imported
                         ' connections still resolves. ServiceConfigId is remapped to the local

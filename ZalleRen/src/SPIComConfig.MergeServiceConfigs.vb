@@ -153,7 +153,7 @@ Partial Public Class SPIComConfig
                 ' Checked against the snapshot taken before deletions. Only AgentConfigIds that
                 ' were not already on the service get a new row. Select True with FirstOrDefault
                 ' gives False when nothing matches.
-                If Not (From a In ExistingServiceConnectionConfigs Where DirectCast(a.AgentConfigsRow, DBAgentConfig.AgentConfigsRow).AgentConfigId = AgentConfigToAdd.AgentConfigId Select True).FirstOrDefault Then
+                If Not (From a In ExistingServiceConnectionConfigs Where a.AgentConfigsRow.AgentConfigId = AgentConfigToAdd.AgentConfigId Select True).FirstOrDefault Then
                     If cSPI.cSPILog.LogIsActive Then
                         cSPI.cSPILog.InsertMsg(String.Format("Adding AgentConfig for '{0}', BindingType={1}, Port={2}, EncryptionType={3}",
                         ServerNameUpper, CType(AgentConfigToAdd.BindingType, MFTEnums.BindingTypes), AgentConfigToAdd.PortNumber, CType(AgentConfigToAdd.EncryptionType, MFTEnums.EncryptionTypes)

@@ -72,7 +72,7 @@ Partial Public Class SPIComConfig
                                         anySelected = anySelected Or au.IsSelected.HasValue
                                         ' The leading space keeps a type key apart from any
                                         ' adapter description in the sorted list.
-                                        sl.Add(CStr(" "c) & adaptertype, au)
+                                        sl.Add(" " & adaptertype, au)
                                     End If
                                     ' Add this network interface
                                     Dim fd = From a In s_DBConfig.NetAdapters Where a.AdapterId = n.Id Select a
@@ -156,26 +156,22 @@ Partial Public Class SPIComConfig
                     Dim AllAdp As ObservableCollection(Of NetAdapterConfig) = Me.AllAdapters
                     _ListenAdapterList = New List(Of NetAdapterConfig)
                     For Each au In AllAdp
-                        Dim au1 As NetAdapterConfig = au
                         ' First pass: a type row with FilterItem set and DoNotSelect clear adds
                         ' every plain adapter of the same type. A plain adapter has neither flag.
-                        If (au1.Flags And NetAdapterConfig.NetAdapter_Flags.FilterItem) <> 0 AndAlso
-                                            (au1.Flags And NetAdapterConfig.NetAdapter_Flags.DoNotSelect) = 0 Then
+                        If (au.Flags And NetAdapterConfig.NetAdapter_Flags.FilterItem) <> 0 AndAlso
+                                            (au.Flags And NetAdapterConfig.NetAdapter_Flags.DoNotSelect) = 0 Then
                             For Each au2 In AllAdp
-                                Dim au21 As NetAdapterConfig = au2
-                                If au21.NetworkInterfaceType = au1.NetworkInterfaceType AndAlso
-                                                    (au21.Flags And (NetAdapterConfig.NetAdapter_Flags.FilterItem Or NetAdapterConfig.NetAdapter_Flags.DoNotSelect)) = Nothing Then
+                                If au2.NetworkInterfaceType = au.NetworkInterfaceType AndAlso
+                                                    (au2.Flags And (NetAdapterConfig.NetAdapter_Flags.FilterItem Or NetAdapterConfig.NetAdapter_Flags.DoNotSelect)) = Nothing Then
                                     _ListenAdapterList.Add(au2)
                                 End If
-                                au21 = Nothing
                             Next au2
                         End If
                     Next au
                     ' Second pass: each plain adapter is added unless it has no IsSelected value
                     ' and a type row with both FilterItem and DoNotSelect exists for its type.
                     For Each au In AllAdp
-                        Dim au1 As NetAdapterConfig = au
-                        If (au1.Flags And (NetAdapterConfig.NetAdapter_Flags.FilterItem Or NetAdapterConfig.NetAdapter_Flags.DoNotSelect)) = Nothing Then
+                        If (au.Flags And (NetAdapterConfig.NetAdapter_Flags.FilterItem Or NetAdapterConfig.NetAdapter_Flags.DoNotSelect)) = Nothing Then
                             Dim AnyFiltered As Boolean = False
                             If Not au.IsSelected.HasValue Then
                                 For Each au2 In AllAdp

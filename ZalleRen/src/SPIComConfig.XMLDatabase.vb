@@ -158,8 +158,7 @@ Partial Public Class SPIComConfig
         ' Walks from the last index down so that removing an entry does not shift the entries
         ' still to be visited.
         For nInd As Integer = s_ServiceConfigs.Count - 1 To 0 Step -1
-            Dim ScItems = s_ServiceConfigs.Values
-            Dim SC As ServiceConfig = ScItems(nInd)
+            Dim SC As ServiceConfig = s_ServiceConfigs.Values(nInd)
             ' Only entries whose row is missing, deleted or detached are candidates for removal;
             ' the lookup below then confirms the dataset has no row with the same key.
             If SC.ServiceConfigsRow Is Nothing OrElse

@@ -287,7 +287,7 @@ Public Class ServiceConfig
     Public Property SystemLimitMbps As Double
         Get
             If _ServiceConfigsRow Is Nothing Then Return 0
-            Return CDbl(ServiceConfigsRow.SystemLimitBytesPerMS) * 8 / 1000
+            Return ServiceConfigsRow.SystemLimitBytesPerMS * 8 / 1000
         End Get
         Set(value As Double)
             ' This is the inverse conversion. For example, 100 Mbps gives 12,500 bytes/ms. The
@@ -302,7 +302,7 @@ Public Class ServiceConfig
     Public Property DestLimitMbps As Double
         Get
             If _ServiceConfigsRow Is Nothing Then Return 0
-            Return CDbl(ServiceConfigsRow.DestLimitBytesPerMS) * 8 / 1000
+            Return ServiceConfigsRow.DestLimitBytesPerMS * 8 / 1000
         End Get
         Set(value As Double)
             Dim BytesPerMS As Double = value * 1000 / 8
@@ -320,13 +320,13 @@ Public Class ServiceConfig
     Public Property SystemLimitPercent As Double
         Get
             If _ServiceConfigsRow Is Nothing Then Return 100
-            Return CDbl(ServiceConfigsRow.SystemLimitPercentOfNet) * 100
+            Return ServiceConfigsRow.SystemLimitPercentOfNet * 100
         End Get
         Set(value As Double)
             ' For example, 50 is stored as 0.5.
             Dim PercentOfNet As Double = value / 100
             If PercentOfNet <> ServiceConfigsRow.SystemLimitPercentOfNet Then
-                ServiceConfigsRow.SystemLimitPercentOfNet = CType(PercentOfNet, Double)
+                ServiceConfigsRow.SystemLimitPercentOfNet = PercentOfNet
                 OnPropertyChanged("SystemLimitPercent")
             End If
         End Set
@@ -921,8 +921,6 @@ Public Class ServiceConfig
 
                     CurrentConnectionConfig = Nothing
 
-                    Dim LocalComputerNameUpper As String = ComputerName.ToUpperInvariant
-
                     ' The named pipe config is refreshed only when it already exists.
                     ' BuildDestinationConfigsFromAgentConnections creates it when it is
                     ' missing.
@@ -960,7 +958,7 @@ Public Class ServiceConfig
                 If DestinationConfigs.Count = 0 OrElse
                         Not (From d In DestinationConfigs
                              Where d.BindingType <> BindingTypes.NamedPipes
-                             Select CType(True, Boolean)).FirstOrDefault Then
+                             Select True).FirstOrDefault Then
                     ' This function uses its own locking
                     CreateDefaultAgentConfigs(ComputerName, AgentConfig_Flags.RunService, BindingTypes.Tcp, EncryptionTypes.None)
                 End If
