@@ -776,9 +776,9 @@ Done:
 
                 For Each AgentConfig In ComputerAgentConfigs
 
-                    ' With a single candidate it is always used. With several, any candidate whose
-                    ' Flags includes 128 is skipped.
-                    If ComputerAgentConfigs.Count <= 1 OrElse (AgentConfig.Flags And 128) = 0 Then
+                    ' With a single candidate it is always used. With several, any candidate
+                    ' flagged IsScheduleService is skipped.
+                    If ComputerAgentConfigs.Count <= 1 OrElse (AgentConfig.Flags And AgentConfig_Flags.IsScheduleService) = 0 Then
                         Dim EncryptionType As Integer
                         Dim PortNumber As Integer = AgentConfig.PortNumber
                         If PortNumber = 0 Then
@@ -905,7 +905,7 @@ Done:
                         .AlterDate = SPIBase.DBDateZero
                         .AlterUser = "Default"
                         .BindingType = BindingTypes.NamedPipes
-                        .EncryptionType = 100
+                        .EncryptionType = EncryptionTypes.Windows
                         .Flags = AgentConfig_Flags.AllowExportLocally
                         .LimitBytesPerMS = 0
                         .LimitPercentOfNet = 1.0
@@ -1001,7 +1001,7 @@ Done:
             If Len(AccessName) = 0 Then
                 AccessName = ComputerName
             End If
-            If (ConfigFlags And 8) = 0 Then
+            If (ConfigFlags And AgentConfig_Flags.IsLegacyOrDiskless) = 0 Then
                 ConfigFlags = ConfigFlags Or AgentConfig_Flags.AllowExportLocally
             End If
 
@@ -1077,7 +1077,7 @@ Done:
 
                 Dim LocalServiceConfigId As Guid = Me.ServiceConfigId
                 ' The local machine's service config is created here if it is missing.
-                LocalServiceConfigId = clsSPIComConfig.FindOrCreateServiceConfig2(MachineName.LocalMachine.ComputerName, False, "", AgentConfig_Flags.AllowExportLocally, BindingTypes.Tcp, EncryptionTypes.Default, 0, CType(0, Server_ServiceConfigsFlags)).ServiceConfigId
+                LocalServiceConfigId = clsSPIComConfig.FindOrCreateServiceConfig2(MachineName.LocalMachine.ComputerName, False, "", AgentConfig_Flags.AllowExportLocally, BindingTypes.Tcp, EncryptionTypes.Default, 0, Server_ServiceConfigsFlags.None).ServiceConfigId
 
                 ' Create default connections from the local machine to this computer.
 

@@ -51,6 +51,6 @@ Partial Public Class SPIComConfig
                 s_DBConfig.AcceptChanges()
                 WriteXMLDatabase()
             End Using
-        Catch ex As Exception : cSPI.SPI_ErrAttach(0, "", False, -1, False, CType(0, SPIBase.EventSeverity), CType(0, SPIBase.EventCategory), ex, "") : Throw : Finally : cSPI.SPIExit(rtn) : End Try
+        Catch ex As Exception : cSPI.SPI_ErrAttach(0, "", False, -1, False, SPIBase.EventSeverity.None, SPIBase.EventCategory.None, ex, "") : Throw : Finally : cSPI.SPIExit(rtn) : End Try
     End Sub
 End Class

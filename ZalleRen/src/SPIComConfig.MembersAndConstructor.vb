@@ -85,7 +85,7 @@ Partial Public Class SPIComConfig
                 ' current own record kept.
                 If (Len(lOldOwnServiceConfig.TracePath) = 0) Then lOldOwnServiceConfig.TracePath = lOwnServiceConfigs.TracePath
                 ' There are additional flags for the core which need to be merged now. Each flag which is not stored in the new database may need code here.
-                lOldOwnServiceConfig.Flags = lOldOwnServiceConfig.Flags Or (lOwnServiceConfigs.Flags And 524288)
+                lOldOwnServiceConfig.Flags = lOldOwnServiceConfig.Flags Or (lOwnServiceConfigs.Flags And SPIStdEnumLib.ServiceFlagValues.SuppressWatchdogMonitoring)
             End If
 
             ' A new database is being established for the first time. Add the records which belong to the database, not to the server itself
@@ -98,7 +98,7 @@ Partial Public Class SPIComConfig
             If cSPI.cSPILog.LogIsActive Then
                 ' m_TraceConfigChanges starts as True, so both dataset dumps are written whenever
                 ' logging is active.
-                If cSPI.DebugMode OrElse m_TraceConfigChanges OrElse ((cSPI.cSPILog.DetailLevel And 128) <> 0) Then
+                If cSPI.DebugMode OrElse m_TraceConfigChanges OrElse ((cSPI.cSPILog.DetailLevel And SPIBase.EventLogDetailLevels.ConfigSetting) <> 0) Then
                     cSPI.cSPILog.InsertMsg("Clone before merge of local config: " + Environment.NewLine + SPIDBLib.SPIAdoNet.DisplayDatasetRows(clsDBConfigLocal, True), True, True)
                     cSPI.cSPILog.InsertMsg("s_DBConfig before merge of local config: " + Environment.NewLine + SPIDBLib.SPIAdoNet.DisplayDatasetRows(s_DBConfig, True), True, True)
                 End If
@@ -241,13 +241,12 @@ Partial Public Class SPIComConfig
         MachineName = MachineName.ToUpperInvariant
         ' This may create a service config for MachineName as a side effect. Its senders are
         ' matched by string equality once the spaces around each are trimmed.
-        Dim ServerSenders As String() = FindOrCreateServiceConfig(MachineName, "", CType(32, SPIStdEnumLib.MFTEnums.AgentConfig_Flags), CType(2, SPIStdEnumLib.MFTEnums.BindingTypes), CType(0, SPIStdEnumLib.MFTEnums.EncryptionTypes), 0, CType(0, SPIStdEnumLib.MFTEnums.Server_ServiceConfigsFlags)).SendIPAddresses
+        Dim ServerSenders As String() = FindOrCreateServiceConfig(MachineName, "", SPIStdEnumLib.MFTEnums.AgentConfig_Flags.ListenPort, SPIStdEnumLib.MFTEnums.BindingTypes.NetTcp, SPIStdEnumLib.MFTEnums.EncryptionTypes.PlainText, 0, SPIStdEnumLib.MFTEnums.Server_ServiceConfigsFlags.None).SendIPAddresses
         For Each s As String In ServerSenders
             If (SendersIPAddress = s.Trim) Then Exit Sub
         Next
         ' fix in the program config mask
-        Dim strInboundMachineName As String = SPIStdBaseWLib.MachineName.LocalMachine.ComputerNameUpper
-        Dim clsServiceConfig As ServiceConfig = FindOrCreateServiceConfig(strInboundMachineName, "", CType(32, SPIStdEnumLib.MFTEnums.AgentConfig_Flags), CType(2, SPIStdEnumLib.MFTEnums.BindingTypes), CType(0, SPIStdEnumLib.MFTEnums.EncryptionTypes), 0, CType(0, SPIStdEnumLib.MFTEnums.Server_ServiceConfigsFlags))
+        FindOrCreateServiceConfig(SPIStdBaseWLib.MachineName.LocalMachine.ComputerNameUpper, "", SPIStdEnumLib.MFTEnums.AgentConfig_Flags.ListenPort, SPIStdEnumLib.MFTEnums.BindingTypes.NetTcp, SPIStdEnumLib.MFTEnums.EncryptionTypes.PlainText, 0, SPIStdEnumLib.MFTEnums.Server_ServiceConfigsFlags.None)
 
         Using lw As SPIStdBaseLib.SPIReaderWriterWait = SPIStdBaseLib.SPIReaderWriterWait.CreateReadLock(s_LockDBAndConfig)
             ' These are the senders of every connection routed through MachineName. Each value may
@@ -269,7 +268,7 @@ Partial Public Class SPIComConfig
         ' connection's senders.
         Throw New SPIStdBaseLib.SPIException(cSPI, Nothing, 0,
           String.Format(SPI_Msg(6962), SPIStdBaseWLib.MachineName.LocalMachine.ComputerName, MachineName, SendersIPAddress),
-          CType(70, SPIStdBaseLib.SPIBase.EventSeverity) _
+          SPIStdBaseLib.SPIBase.EventSeverity.Error _
         , CType(147, SPIStdBaseLib.SPIBase.EventCategory))
     End Sub
 #End Region ' Properties

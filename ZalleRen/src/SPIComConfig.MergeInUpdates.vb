@@ -76,7 +76,7 @@ Partial Public Class SPIComConfig
             If cSPI.cSPILog.LogIsActive Then
                 ' Bit 128 of DetailLevel, DebugMode or m_TraceConfigChanges each turn on the dump.
                 ' Dumping every row is costly, so it is kept behind these checks.
-                If cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And 128) <> 0 Then
+                If cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And SPIBase.EventLogDetailLevels.ConfigSetting) <> 0 Then
                     cSPI.cSPILog.InsertMsg("Original s_DBConfig: " & Environment.NewLine & SPIAdoNet.DisplayDatasetRows(s_DBConfig, True), True, True)
                 End If
             End If

@@ -60,7 +60,7 @@ Partial Public Class SPIComConfig
                                             dbr.AdapterId = adaptertype
                                             dbr.AlterDate = Date.UtcNow
                                             dbr.Description = adaptertype
-                                            dbr.Flags = 4I
+                                            dbr.Flags = NetAdapterConfig.NetAdapter_Flags.FilterItem
                                             dbr.NetworkInterfaceType = CInt(n.NetworkInterfaceType)
                                             dbr.ServiceConfigId = sc.ServiceConfigId
                                             s_DBConfig.NetAdapters.AddNetAdaptersRow(dbr)

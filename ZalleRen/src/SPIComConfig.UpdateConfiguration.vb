@@ -59,7 +59,7 @@ Partial Public Class SPIComConfig
                 If (cSPI.cSPILog.LogIsActive) Then
                     ' Format: Events based so that it only takes one log line to
                     ' Copy objects from active DB to config to generate the diff file.
-                    If (cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And 128) <> 0) Then
+                    If (cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And EventLogDetailLevels.ConfigSetting) <> 0) Then
                         cSPI.cSPILog.InsertMsg($"IsImported={IsImported}, DBUpdates: " & Environment.NewLine _
                         & DisplayDatasetRows(DBUpdates, True), True, True)
                     End If
@@ -131,7 +131,7 @@ Partial Public Class SPIComConfig
                             .Flags = ServiceConfig.Flags
                             If (IsImported = True) Then
                                 ' Clear LOCALONLY flag
-                                .Flags = (.Flags Or 512) And (Not 1024)
+                                .Flags = (.Flags Or 512) And (Not MFTEnums.Server_ServiceConfigsFlags.ServiceConfigsFlag_Local)
                             End If
                             .MaxDiskBusy = ServiceConfig.MaxDiskBusy
                             .MaxFileCopies = ServiceConfig.MaxFileCopies
@@ -221,9 +221,9 @@ Partial Public Class SPIComConfig
                                             Select a).ToList
                     For Each AgentConfig As DBAgentConfig.AgentConfigsRow In AgentConfigList
                         ' When a service config has more than one agent in the update, only agents
-                        ' with flag 64 set are merged. The rest never reach AgentConfigIdMap, so
-                        ' connections routed through them are skipped below.
-                        If (AgentConfigList.Count <= 1 OrElse (AgentConfig.Flags And 64) <> 0) Then
+                        ' flagged UseForConfiguration are merged. The rest never reach
+                        ' AgentConfigIdMap, so connections routed through them are skipped below.
+                        If (AgentConfigList.Count <= 1 OrElse (AgentConfig.Flags And MFTEnums.AgentConfig_Flags.UseForConfiguration) <> 0) Then
                             ' Verify the Port Number IF it does not need to be done now.
                             Dim ActorPortNumber As Integer = AgentConfig.PortNumber
                             ' Port 0 and encryption type 0 stand for the defaults, on both sides of the
@@ -427,7 +427,7 @@ Partial Public Class SPIComConfig
                 If (cSPI.cSPILog.LogIsActive) Then
                     ' Format: Events based so that it only takes one log line to
                     ' Copy objects from active DB to config to generate the diff file.
-                    If (cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And 128) <> 0) Then
+                    If (cSPI.DebugMode OrElse m_TraceConfigChanges OrElse (cSPI.cSPILog.DetailLevel And EventLogDetailLevels.ConfigSetting) <> 0) Then
                         cSPI.cSPILog.InsertMsg("Updated configuration dataset: " & Environment.NewLine _
                             & DisplayDatasetRows(s_DBConfig, True),
                             True, True)

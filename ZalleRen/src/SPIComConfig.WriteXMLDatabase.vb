@@ -88,9 +88,9 @@ Partial Public Class SPIComConfig
 				SENECADB.AcceptChanges()
 
 				'remove ServiceConfigs that are not for the local machine
-				For Each serviceConfigId In (From s In SENECADB.ServiceConfigs Group Join a In SENECADB.AgentConfigs On s.ServiceConfigId Equals a.ServiceConfigId Into ag = Group Where ag.Count = 0 And (s.Flags And 1024) = 0 Select id = s.ServiceConfigId).ToList
-					' Only ServiceConfigs with no AgentConfigs left and flag bit 1024 clear reach
-					' here, and those for this machine are kept.
+				For Each serviceConfigId In (From s In SENECADB.ServiceConfigs Group Join a In SENECADB.AgentConfigs On s.ServiceConfigId Equals a.ServiceConfigId Into ag = Group Where ag.Count = 0 And (s.Flags And Server_ServiceConfigsFlags.ServiceConfigsFlag_Local) = 0 Select id = s.ServiceConfigId).ToList
+					' Only ServiceConfigs with no AgentConfigs left and ServiceConfigsFlag_Local clear
+					' reach here, and those for this machine are kept.
 					Dim serviceConfig = SENECADB.ServiceConfigs.FindByServiceConfigId(serviceConfigId)
 					If Not (serviceConfig.ComputerName.ToUpperInvariant = MachineName.LocalMachine.ComputerNameUpper) Then
 						If cSPI.cSPILog.LogIsActive Then cSPI.cSPILog.InsertMsg(String.Format("Removing ServiceConfigs for ComputerName={0}, ServiceConfigId={1}", serviceConfig.ComputerName, serviceConfig.ServiceConfigId.ToString), True, True)

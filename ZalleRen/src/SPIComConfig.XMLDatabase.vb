@@ -316,7 +316,7 @@ Partial Public Class SPIComConfig
                     .AgentOptions = 0
                     .AlterDate = DateTime.UtcNow
                     .AlterUser = "System"
-                    .CertFindType = 7
+                    .CertFindType = Security.Cryptography.X509Certificates.X509FindType.FindByTimeNotYetValid
                     .CertMatchValue = ""
                     .ComputerName = MachineName.LocalMachine.ComputerName
                     .DBGUID = Guid.Empty   ' This is the primary database, so give it the NULL Guid Id

@@ -166,7 +166,7 @@ Public Class ServiceConfig
             ' until a row has been loaded. Most getters below follow the same rule, while
             ' their setters go through ServiceConfigsRow and therefore need a row to exist.
             If _ServiceConfigsRow Is Nothing Then
-                Return CType(Nothing, Server_ServiceConfigsFlags)
+                Return Server_ServiceConfigsFlags.None
             Else
                 Return ServiceConfigsRow.Flags
             End If
