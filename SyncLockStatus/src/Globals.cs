@@ -388,14 +388,14 @@ namespace SyncLockStatus
                             // its being removed on a lower index later in this loop.
                             for (int Index = m_IdxLockStatus.Count - 1; Index >= 0; Index--)
                             {
-                                LockStatusRec lockstatusrecTemp = m_IdxLockStatus.Values.ElementAtOrDefault(Index);
+                                LockStatusRec LockStatusRecAtIndex = m_IdxLockStatus.Values.ElementAtOrDefault(Index);
 
                                 // Only records from the signalling scheduler are dropped. Locks
                                 // held on other schedulers stay in both collections.
-                                if (lockstatusrecTemp.ComServiceId == ComServiceId)
+                                if (LockStatusRecAtIndex.ComServiceId == ComServiceId)
                                 {
                                     g_LockList.Remove(m_IdxLockStatus.Values.ElementAtOrDefault(Index));
-                                    m_IdxLockStatus.Remove(lockstatusrecTemp.LockId);
+                                    m_IdxLockStatus.Remove(LockStatusRecAtIndex.LockId);
                                 }
                             }
                         }
@@ -933,14 +933,14 @@ namespace SyncLockStatus
 
         public static string UserIdUppercase
         {
-            get { return UserIdUppercase_name; }
+            get { return _UserIdUppercase; }
         }
 
         /// <summary>
         /// Computed once, when the type is initialised, in the form DOMAIN\USER in invariant upper
         /// case. Example: domain "Dom" and user "user1" give "DOM\USER1".
         /// </summary>
-        private static string UserIdUppercase_name = (Environment.UserDomainName + "\\" + Environment.UserName).ToUpperInvariant();
+        private static string _UserIdUppercase = (Environment.UserDomainName + "\\" + Environment.UserName).ToUpperInvariant();
 
         internal static string m_ConnectionsUsers = "";
 
