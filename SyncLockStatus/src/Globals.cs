@@ -662,7 +662,6 @@ namespace SyncLockStatus
         {
             SchedulerServiceItem ValueReturned = null;
             int Trace = 0;
-            ValueReturned = null;
 
             try
             {
@@ -956,7 +955,6 @@ namespace SyncLockStatus
             IntPtr hEnum = IntPtr.Zero;
             IntPtr ptrBase = IntPtr.Zero;
 
-            ValueReturned = false;
             try
             {
                 Trace = SPIBaseSource.cSPI.SPIEnter("Globals.UpdateConnectionUsers", SPIBase.EnterExitTraceLevels.ENTEREXIT);
@@ -1048,7 +1046,7 @@ namespace SyncLockStatus
                         // offset i * Marshal.SizeOf(NETRESOURCE). PtrToStructure copies the
                         // strings into managed ones, so the buffer can be freed afterwards in the
                         // finally.
-                        Resource = (WinAPIs.NETRESOURCE)Marshal.PtrToStructure(new IntPtr((long)((long)ptrBase + (Marshal.SizeOf(Resource) * i))), typeof(WinAPIs.NETRESOURCE));
+                        Resource = (WinAPIs.NETRESOURCE)Marshal.PtrToStructure(new IntPtr((long)ptrBase + (Marshal.SizeOf(Resource) * i)), typeof(WinAPIs.NETRESOURCE));
 
                         if (SPIBaseSource.cSPI.cSPILog.LogIsActive)
                         {
